@@ -1,0 +1,7 @@
+Public Interface IPortal
+    Function VerificaSeEscritorioHabilitadoPortal(pstrCnpjEscritorio As String) As Boolean
+    Function VerificaSeClienteHabilitadoPortal(pstrCnpjEmpresa As String) As Boolean
+    Function RetornaIdPerfilClientePortal(pstrCnpjEmpresa As String) As Integer
+    Function VerificaCaminho(pstrEmpresa As String, pstrCompetencia As String)
+    Sub BuscaNotasPortal(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+End Interface
