@@ -1960,7 +1960,7 @@ Public Class AgenteDAL
 
         Try
 
-            If penuTipo = EnuMascaraGrid.Documento Then
+            If penuTipo = EnuMascaraGrid.Cnpj Then
                 'RETIRA CARACTERES INVÁLIDOS
                 strRetorno = pobjConteudo.ToString.Replace(".", String.Empty).Replace("-", String.Empty).Replace("/", String.Empty)
                 'CASO O LENGTH SEJA UM CPF/CNPJ APLICA A MÁSCARA
@@ -1971,7 +1971,7 @@ Public Class AgenteDAL
                 ElseIf strRetorno.Length = 14 Then
                     strRetorno = strRetorno.Insert(2, ".").Insert(6, ".").Insert(10, "/").Insert(15, "-")
                 End If
-            ElseIf penuTipo = EnuMascaraGrid.Tempo Then
+            ElseIf penuTipo = EnuMascaraGrid.TempoBusca Then
                 If Not String.IsNullOrEmpty(Convert.ToString(pobjConteudo)) Then
                     '1000 milisegundo = 1 segundo
                     Dim lngSegundos As Long = Convert.ToInt64(pobjConteudo) / 1000

@@ -905,7 +905,7 @@ Public Class ComumDAL
     ''' <summary>
     ''' Last day of pData's month, at midnight.
     ''' </summary>
-    Public Function UltimoDiaDoMes(ByVal pData As DateTime) As DateTime
+    Public Function UltimoDiaDoMes(ByVal pData As DateTime) As DateTime Implements IComum.UltimoDiaDoMes
         '*************************************************************************************
         '** Funcao          : UltimoDiaDoMes
         '**                   
@@ -2422,7 +2422,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "VerificaSeEmpresaCompetenciaApurada(pstrEmpresa As String, pstrCompetencia As String) As Boolean"
-    Public Function VerificaSeEmpresaCompetenciaApurada(pstrEmpresa As String, pstrCompetencia As String) As Boolean
+    Public Function VerificaSeEmpresaCompetenciaApurada(pstrEmpresa As String, pstrCompetencia As String) As Boolean Implements IComum.VerificaSeEmpresaCompetenciaApurada
         '***************************************************************************************
         '** Funcao          : VerificaSeEmpresaCompetenciaApurada
         '**
@@ -2447,7 +2447,7 @@ Public Class ComumDAL
     ''' Exercicio 0 means the current calendar year, not FiltroInfo; RetornaRazaoSocial uses
     ''' FiltroInfo instead.
     ''' </summary>
-    Public Function RetornaInscricaoEmpresa(pstrEmpresa As String, Optional pintExercicio As Short = 0) As String
+    Public Function RetornaInscricaoEmpresa(pstrEmpresa As String, Optional pintExercicio As Short = 0) As String Implements IComum.RetornaInscricaoEmpresa
         '*************************************************************************************
         '** Funcao: RetornaInscricaoEmpresa
         '**
@@ -2472,7 +2472,7 @@ Public Class ComumDAL
     ''' <summary>
     ''' Exercicio 0 means the current calendar year, as in RetornaInscricaoEmpresa.
     ''' </summary>
-    Public Function RetornaCNPJEmpresa(pstrEmpresa As String, Optional pintExercicio As Short = 0) As String
+    Public Function RetornaCNPJEmpresa(pstrEmpresa As String, Optional pintExercicio As Short = 0) As String Implements IComum.RetornaCNPJEmpresa
         '*************************************************************************************
         '** Funcao: RetornaCNPJEmpresa
         '**
@@ -2498,7 +2498,7 @@ Public Class ComumDAL
     ''' Decoding runs first, so invalid Base64 fails before any folder is created.
     ''' pstrCaminhoArquivo needs a folder part. An existing file is overwritten.
     ''' </summary>
-    Public Sub SalvarArquivoBase64(pstrArquivoBase64 As String, pstrCaminhoArquivo As String)
+    Public Sub SalvarArquivoBase64(pstrArquivoBase64 As String, pstrCaminhoArquivo As String) Implements IComum.SalvarArquivoBase64
         '***************************************************************************************
         '** Funcao          : SalvarArquivoBase64
         '**
@@ -2521,8 +2521,98 @@ Public Class ComumDAL
     End Sub
 #End Region
 
+#Region "CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean)"
+    ''' <summary>
+    ''' Adds pstrArquivo to pstrArquivoZip and creates the archive if it does not exist. A file
+    ''' whose name is already in the archive is not added again.
+    ''' </summary>
+    Public Sub CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean) Implements IComum.CompactaArquivoZip
+        Try
+            ' The source is opened before the archive is touched, so a missing source file fails
+            ' before any zip file is created. This stream is closed only on the path that reaches
+            ' fs.Close.
+            Dim fs As FileStream = New FileStream(pstrArquivo, FileMode.Open, FileAccess.Read)
+            Dim fi As FileInfo = New FileInfo(pstrArquivo)
+            Dim i As Int32 = 0
+            Dim QuantLidos As Int64 = 0
+            Dim bytes() As Byte
+            Dim Texto As String
+            Dim blnCriaEntry As Boolean = True
+
+            ' If the archive is missing, a zero-length file is created. ZipArchive in Update mode
+            ' accepts an empty stream and writes a new archive when it is disposed.
+            If Not File.Exists(pstrArquivoZip) Then
+                Using fileOut As FileStream = New FileStream(pstrArquivoZip, FileMode.Create)
+                End Using
+            Else
+                ' The existing archive is opened read-only just to look for a clash. It is
+                ' disposed before being reopened for update, so the two handles never overlap.
+                Using zipPesquisa As ZipArchive = System.IO.Compression.ZipFile.OpenRead(pstrArquivoZip)
+                    For Each fItem As ZipArchiveEntry In zipPesquisa.Entries
+                        ' An entry of length zero never blocks the new entry, even when its name
+                        ' matches. Directory entries have an empty Name, so they never match
+                        ' either.
+                        If fItem.Length <> 0 Then
+                            ' The match uses Name, the file name without any folder. An entry with
+                            ' the same file name in any folder of the archive counts as a
+                            ' duplicate.
+                            If fi.Name = fItem.Name Then
+                                blnCriaEntry = False
+                                Exit For
+                            End If
+                        End If
+                    Next
+                End Using
+            End If
+
+            If blnCriaEntry Then
+                ' The file exists here in both branches, because it was either created above or
+                ' found. That makes FileMode.Open valid.
+                Using fileZip As FileStream = New FileStream(pstrArquivoZip, FileMode.Open)
+                    Using zip As ZipArchive = New ZipArchive(fileZip, ZipArchiveMode.Update)
+                        ' The entry is named from fi.Name, so the source folder path is dropped
+                        ' and the file goes to the root of the archive.
+                        Dim zipentry As ZipArchiveEntry = zip.CreateEntry(fi.Name)
+                        Using writer As StreamWriter = New StreamWriter(zipentry.Open(), System.Text.Encoding.Default)
+                            ' The buffer is sized from the stream length, and CInt limits the size
+                            ' to the Int32 range. A zero-length file gives an empty array, and the
+                            ' loop below exits on its first read.
+                            ReDim bytes(CInt(fs.Length) - 1)
+                            ' ReadByte returns -1 at end of stream, which ends the loop.
+                            ' QuantLidos also advances on that final -1 without storing anything.
+                            ' For a 3-byte file, bytes 0..2 are filled and QuantLidos ends at 4.
+                            Do Until i = -1
+                                i = fs.ReadByte
+                                If i <> -1 Then
+                                    bytes(CInt(QuantLidos)) = CType(i, Byte)
+                                End If
+                                QuantLidos += 1
+                            Loop
+                            ' The bytes are decoded with Encoding.Default, the same encoding the
+                            ' writer uses to write them back into the entry.
+                            Texto = System.Text.Encoding.Default.GetString(bytes).ToString()
+                            writer.Write(Texto)
+                            QuantLidos = 0
+                        End Using
+                    End Using
+                End Using
+            Else
+                ' On a duplicate with pblnAlerta False, nothing is written and the method returns
+                ' normally.
+                If pblnAlerta Then
+                    Throw New Exception("Já existe esse arquivo!")
+                End If
+            End If
+            fs.Close()
+            fi = Nothing
+        Catch ex As Exception
+            Throw New Exception(ex.Message)
+        End Try
+    End Sub
+#End Region
+
 #Region "RetornaNomeMunicipio(pCodMunicipio As String) As String"
-    Public Function RetornaNomeMunicipio(pCodMunicipio As String) As String
+    Public Function RetornaNomeMunicipio(pCodMunicipio As String) As String Implements IComum.RetornaNomeMunicipio
         '***************************************************************************************
         '** Funcao          : RetornaNomeMunicipio
         '**
@@ -2541,7 +2631,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "RetornaCodigoUF(pCodMunicipio As String) As String"
-    Public Function RetornaCodigoUF(pCodMunicipio As String) As String
+    Public Function RetornaCodigoUF(pCodMunicipio As String) As String Implements IComum.RetornaCodigoUF
         '***************************************************************************************
         '** Funcao          : RetornaCodigoUF
         '**
@@ -2565,7 +2655,7 @@ Public Class ComumDAL
     ''' <summary>
     ''' Maps a state number to its abbreviation. Unlisted numbers give an empty string.
     ''' </summary>
-    Public Function RetornaCodigoUF(pNroUF As Short) As String
+    Public Function RetornaCodigoUF(pNroUF As Short) As String Implements IComum.RetornaCodigoUF
         '***************************************************************************************
         '** Funcao          : RetornaCodigoUF
         '**
@@ -2716,7 +2806,7 @@ Public Class ComumDAL
     ''' the matrix has one, otherwise "000000". The exercicio is taken from FiltroInfo as in
     ''' RetornaRazaoSocial.
     ''' </summary>
-    Public Function RetornaCodigoPlano(pEmpresa As String) As String
+    Public Function RetornaCodigoPlano(pEmpresa As String) As String Implements IComum.RetornaCodigoPlano
         '***************************************************************************************
         '** Funcao          : RetornaCodigoPlano
         '**
@@ -2735,7 +2825,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "RetornaRazaoSocialEmpresa(pEmpresa As String) As String"
-    Public Function RetornaRazaoSocialEmpresa(pEmpresa As String) As String
+    Public Function RetornaRazaoSocialEmpresa(pEmpresa As String) As String Implements IComum.RetornaRazaoSocialEmpresa
         '***************************************************************************************
         '** Funcao          : RetornaRazaoSocialEmpresa
         '**
@@ -2759,7 +2849,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "RetornaRazaoSocialFornecedor(pCodigo As Integer) As String"
-    Public Function RetornaRazaoSocialFornecedor(pCodigo As Integer) As String
+    Public Function RetornaRazaoSocialFornecedor(pCodigo As Integer) As String Implements IComum.RetornaRazaoSocialFornecedor
         '***************************************************************************************
         '** Funcao          : RetornaRazaoSocialFornecedor
         '**
@@ -2789,7 +2879,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "RetornaRazaoSocialCliente(pCodigo As Integer) As String"
-    Public Function RetornaRazaoSocialCliente(pCodigo As Integer) As String
+    Public Function RetornaRazaoSocialCliente(pCodigo As Integer) As String Implements IComum.RetornaRazaoSocialCliente
         '***************************************************************************************
         '** Funcao          : RetornaRazaoSocialCliente
         '**
@@ -2822,7 +2912,7 @@ Public Class ComumDAL
     ''' <summary>
     ''' Read per period from empresacompetencias, not per exercicio.
     ''' </summary>
-    Public Function RetornaTipoLucroEmpresa(pEmpresa As String, pCompetencia As String) As String
+    Public Function RetornaTipoLucroEmpresa(pEmpresa As String, pCompetencia As String) As String Implements IComum.RetornaTipoLucroEmpresa
         '***************************************************************************************
         '** Funcao          : RetornaTipoLucroEmpresa
         '**
@@ -2837,7 +2927,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "RetornaTipoContabilEmpresa(pEmpresa As String, pExercicio As Short) As String"
-    Public Function RetornaTipoContabilEmpresa(pEmpresa As String, pExercicio As Short) As String
+    Public Function RetornaTipoContabilEmpresa(pEmpresa As String, pExercicio As Short) As String Implements IComum.RetornaTipoContabilEmpresa
         '***************************************************************************************
         '** Funcao          : RetornaTipoContabilEmpresa
         '**
@@ -2852,7 +2942,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "RetornaInicioSpedContribuicoes(pEmpresa As String, pExercicio As Short) As String"
-    Public Function RetornaInicioSpedContribuicoes(pEmpresa As String, pExercicio As Short) As String
+    Public Function RetornaInicioSpedContribuicoes(pEmpresa As String, pExercicio As Short) As String Implements IComum.RetornaInicioSpedContribuicoes
         '***************************************************************************************
         '** Funcao          : RetornaInicioSpedContribuicoes
         '**
@@ -2867,7 +2957,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "VerificaSeEmpresaTemCentroCusto(pEmpresa As String, pExercicio As Short) As Boolean"
-    Public Function VerificaSeEmpresaTemCentroCusto(pEmpresa As String, pExercicio As Short) As Boolean
+    Public Function VerificaSeEmpresaTemCentroCusto(pEmpresa As String, pExercicio As Short) As Boolean Implements IComum.VerificaSeEmpresaTemCentroCusto
         '***************************************************************************************
         '** Funcao          : VerificaSeEmpresaTemCentroCusto
         '**
@@ -2887,7 +2977,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "VerificaSeEmpresaContabilizaRetencao(pEmpresa As String, pExercicio As Short) As Boolean"
-    Public Function VerificaSeEmpresaContabilizaRetencao(pEmpresa As String, pExercicio As Short) As Boolean
+    Public Function VerificaSeEmpresaContabilizaRetencao(pEmpresa As String, pExercicio As Short) As Boolean Implements IComum.VerificaSeEmpresaContabilizaRetencao
         '***************************************************************************************
         '** Funcao          : VerificaSeEmpresaContabilizaRetencao
         '**
@@ -2906,7 +2996,7 @@ Public Class ComumDAL
 #End Region
 
 #Region "VerificaSeExistrTrigger(pTabela As String, pTrigger As String) As Boolean"
-    Public Function VerificaSeExistrTrigger(pTabela As String, pTrigger As String) As Boolean
+    Public Function VerificaSeExistrTrigger(pTabela As String, pTrigger As String) As Boolean Implements IComum.VerificaSeExistrTrigger
         '***************************************************************************************
         '** Funcao          : VerificaSeExistrTrigger
         '**
@@ -2931,7 +3021,7 @@ Public Class ComumDAL
     ''' <summary>
     ''' True only for non-empty text made of ASCII digits. Empty gives False and Nothing throws.
     ''' </summary>
-    Public Function SoTemNumero(pstrTexto As String) As Boolean
+    Public Function SoTemNumero(pstrTexto As String) As Boolean Implements IComum.SoTemNumero
         '*************************************************************************************
         '** Funcao: SoTemNumero
         '**

@@ -45,4 +45,24 @@ Public Interface IComum
     Function DecodificaStringURL(ByRef pstrTextoCodificado As String) As String
     Function DecodificaStringBase64(ByRef pstrTextoCodificadoBase64 As String) As String
     Function RetornaTamanhoColuna() As Decimal
+    Function UltimoDiaDoMes(pData As Date) As Date
+    Function VerificaSeEmpresaCompetenciaApurada(pstrEmpresa As String, pstrCompetencia As String) As Boolean
+    Function RetornaInscricaoEmpresa(pstrEmpresa As String, Optional pintExercicio As Short = 0) As String
+    Function RetornaCNPJEmpresa(pstrEmpresa As String, Optional pintExercicio As Short = 0) As String
+    Sub SalvarArquivoBase64(pstrArquivoBase64 As String, pstrCaminhoArquivo As String)
+    Sub CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean)
+    Function RetornaNomeMunicipio(pCodMunicipio As String) As String
+    Function RetornaCodigoUF(pCodMunicipio As String) As String
+    Function RetornaCodigoUF(pNroUF As Short) As String
+    Function RetornaCodigoPlano(pEmpresa As String) As String
+    Function RetornaRazaoSocialEmpresa(pEmpresa As String) As String
+    Function RetornaRazaoSocialFornecedor(pCodigo As Integer) As String
+    Function RetornaRazaoSocialCliente(pCodigo As Integer) As String
+    Function RetornaTipoLucroEmpresa(pEmpresa As String, pCompetencia As String) As String
+    Function RetornaTipoContabilEmpresa(pEmpresa As String, pExercicio As Short) As String
+    Function RetornaInicioSpedContribuicoes(pEmpresa As String, pExercicio As Short) As String
+    Function VerificaSeEmpresaTemCentroCusto(pEmpresa As String, pExercicio As Short) As Boolean
+    Function VerificaSeEmpresaContabilizaRetencao(pEmpresa As String, pExercicio As Short) As Boolean
+    Function VerificaSeExistrTrigger(pTabela As String, pTrigger As String) As Boolean
+    Function SoTemNumero(pstrTexto As String) As Boolean
 End Interface

@@ -4,4 +4,5 @@ Public Interface IPortal
     Function RetornaIdPerfilClientePortal(pstrCnpjEmpresa As String) As Integer
     Function VerificaCaminho(pstrEmpresa As String, pstrCompetencia As String)
     Sub BuscaNotasPortal(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+    Function ValidaPortal(pstrpstrCnpjEscritorio As String, pstrCnpjEmpresa As String) As Boolean
 End Interface

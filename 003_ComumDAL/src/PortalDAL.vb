@@ -246,4 +246,38 @@ Public Class PortalDAL
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Checks run in this order: office CNPJ present, office has a portal profile, client has a
+    ''' portal profile. The first failed check throws, so this never returns False.
+    ''' </summary>
+    Public Function ValidaPortal(pstrpstrCnpjEscritorio As String, pstrCnpjEmpresa As String) As Boolean Implements IPortal.ValidaPortal
+        Try
+            Dim Val As Boolean = False
+
+            If String.IsNullOrEmpty(pstrpstrCnpjEscritorio) Then
+                Throw New Exception("Favor informar nos Parâmetros da Escrita Fiscal o CNPJ do Escritório.")
+            End If
+
+            ' These checks call this class's own methods, so their errors bypass the FormataErro
+            ' wrapping of PortalBLL's public check methods.
+            If (Me.VerificaSeEscritorioHabilitadoPortal(pstrpstrCnpjEscritorio) = False) Then
+                Throw New Exception("O escritório não possui um perfil no BuddyWeb Portal para ter acesso às notas de seus clientes. Para maiores informações sobre esse novo produto, contactar o suporte técnico do Zentevo Data.")
+            End If
+
+            ' The client CNPJ is not tested for empty here. It is passed straight to the data
+            ' layer.
+            If (Me.VerificaSeClienteHabilitadoPortal(pstrCnpjEmpresa) = False) Then
+                Throw New Exception("A empresa não possui um perfil no BuddyWeb Portal para armazenamento de seus arquivos eletrônicos na nuvem. Para maiores informações sobre esse novo produto, contactar o suporte técnico do Zentevo Data.")
+
+            End If
+            Val = True
+
+            Return Val
+
+        Catch ex As Exception
+            Throw New Exception(ex.Message)
+
+        End Try
+    End Function
 End Class

@@ -24,10 +24,10 @@ Public Class ComumBLL
     End Sub
 
     ''' <summary>
-    ''' This method and SetSaveSetting carry no Implements clause. They are reachable only through a
-    ''' ComumBLL reference, not through IComum.
+    ''' This method and SetSaveSetting implement IComum, so they are reachable through a ComumBLL
+    ''' reference and through IComum alike.
     ''' </summary>
-    Public Sub GetSaveSetting(pstrName As String, pstrSection As String, pstrKey As String, ByRef pstrRetorno As String, penuOpcao As EnuSetSaveSetting)
+    Public Sub GetSaveSetting(pstrName As String, pstrSection As String, pstrKey As String, ByRef pstrRetorno As String, penuOpcao As EnuSetSaveSetting) Implements IComum.GetSaveSetting
 
         Try
             ' pstrRetorno is ByRef, so any value the data layer assigns to it becomes visible to
@@ -42,7 +42,7 @@ Public Class ComumBLL
 
     End Sub
 
-    Public Sub SetSaveSetting(pstrName As String, pstrSection As String, pstrKey As String, ByRef pObjeto As Object, penuOpcao As EnuSetSaveSetting)
+    Public Sub SetSaveSetting(pstrName As String, pstrSection As String, pstrKey As String, ByRef pObjeto As Object, penuOpcao As EnuSetSaveSetting) Implements IComum.SetSaveSetting
 
         Try
             ' pObjeto is ByRef, so the data layer can replace the caller's object.
@@ -596,83 +596,8 @@ Public Class ComumBLL
     Public Sub CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean) Implements IComum.CompactaArquivoZip
 
         Try
-            ' The source is opened before the archive is touched, so a missing source file fails
-            ' before any zip file is created. This stream is closed only on the path that reaches
-            ' fs.Close.
-            Dim fs As FileStream = New FileStream(pstrArquivo, FileMode.Open, FileAccess.Read)
-            Dim fi As FileInfo = New FileInfo(pstrArquivo)
-            Dim i As Int32 = 0
-            Dim QuantLidos As Int64 = 0
-            Dim bytes() As Byte
-            Dim Texto As String
-            Dim blnCriaEntry As Boolean = True
+            objComum.CompactaArquivoZip(pstrArquivoZip, pstrArquivo, pblnAlerta)
 
-            ' If the archive is missing, a zero-length file is created. ZipArchive in Update mode
-            ' accepts an empty stream and writes a new archive when it is disposed.
-            If Not File.Exists(pstrArquivoZip) Then
-                Using fileOut As FileStream = New FileStream(pstrArquivoZip, FileMode.Create)
-                End Using
-            Else
-                ' The existing archive is opened read-only just to look for a clash. It is
-                ' disposed before being reopened for update, so the two handles never overlap.
-                Using zipPesquisa As ZipArchive = System.IO.Compression.ZipFile.OpenRead(pstrArquivoZip)
-                    For Each fItem As ZipArchiveEntry In zipPesquisa.Entries
-                        ' An entry of length zero never blocks the new entry, even when its name
-                        ' matches. Directory entries have an empty Name, so they never match
-                        ' either.
-                        If fItem.Length <> 0 Then
-                            ' The match uses Name, the file name without any folder. An entry with
-                            ' the same file name in any folder of the archive counts as a
-                            ' duplicate.
-                            If fi.Name = fItem.Name Then
-                                blnCriaEntry = False
-                                Exit For
-                            End If
-                        End If
-                    Next
-                End Using
-            End If
-
-            If blnCriaEntry Then
-                ' The file exists here in both branches, because it was either created above or
-                ' found. That makes FileMode.Open valid.
-                Using fileZip As FileStream = New FileStream(pstrArquivoZip, FileMode.Open)
-                    Using zip As ZipArchive = New ZipArchive(fileZip, ZipArchiveMode.Update)
-                        ' The entry is named from fi.Name, so the source folder path is dropped
-                        ' and the file goes to the root of the archive.
-                        Dim zipentry As ZipArchiveEntry = zip.CreateEntry(fi.Name)
-                        Using writer As StreamWriter = New StreamWriter(zipentry.Open(), System.Text.Encoding.Default)
-                            ' The buffer is sized from the stream length, and CInt limits the size
-                            ' to the Int32 range. A zero-length file gives an empty array, and the
-                            ' loop below exits on its first read.
-                            ReDim bytes(CInt(fs.Length) - 1)
-                            ' ReadByte returns -1 at end of stream, which ends the loop.
-                            ' QuantLidos also advances on that final -1 without storing anything.
-                            ' For a 3-byte file, bytes 0..2 are filled and QuantLidos ends at 4.
-                            Do Until i = -1
-                                i = fs.ReadByte
-                                If i <> -1 Then
-                                    bytes(CInt(QuantLidos)) = CType(i, Byte)
-                                End If
-                                QuantLidos += 1
-                            Loop
-                            ' The bytes are decoded with Encoding.Default, the same encoding the
-                            ' writer uses to write them back into the entry.
-                            Texto = System.Text.Encoding.Default.GetString(bytes).ToString()
-                            writer.Write(Texto)
-                            QuantLidos = 0
-                        End Using
-                    End Using
-                End Using
-            Else
-                ' On a duplicate with pblnAlerta False, nothing is written and the method returns
-                ' normally.
-                If pblnAlerta Then
-                    Throw New Exception("Já existe esse arquivo!")
-                End If
-            End If
-            fs.Close()
-            fi = Nothing
         Catch ex As Exception
             ' Only the message is carried over, so the duplicate-file text reaches the caller
             ' unformatted. FormataErro is not applied here.

@@ -1,0 +1,4 @@
+Public Module Programa
+    Public Sub Main()
+    End Sub
+End Module
