@@ -180,10 +180,10 @@ Public Class ComumDAL
 
                 If InStr(1, pstrLogradouro, ",") > 0 Then
 
-                    ' Both positions are 1-based InStr results. The first is measured in the
-                    ' street text and used to cut it. The second is measured in the full address
-                    ' and used to find where the number starts.
-                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, ",")
+                    ' Both positions are 1-based InStr results. The first, less one, is the
+                    ' length of the street text before the comma. The second is measured in the
+                    ' full address and used to find where the number starts.
+                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, ",") - 1
                     intEspacoComplemento = InStr(1, pstrEndereco, ",")
 
                     blnTipoComplemento = True
@@ -222,7 +222,7 @@ Public Class ComumDAL
 
                 ElseIf InStr(1, pstrLogradouro, "-") > 0 Then
 
-                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, "-")
+                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, "-") - 1
                     intEspacoComplemento = InStr(1, pstrEndereco, "-")
                     blnTipoComplemento = True
 
