@@ -314,8 +314,8 @@ Public Class ComumDAL
 
                     If Not pstrNumero.Length = intEspacoComplemento1 Then
 
-                        pstrNumero = pstrNumero.Substring(intEspacoComplemento1 + 1, pstrNumero.Length - intEspacoComplemento1 - 1).Trim()
-                        pstrComplemento = Microsoft.VisualBasic.Left(pstrNumero, intEspacoComplemento1 - 1).Trim()
+                        pstrComplemento = pstrNumero.Substring(intEspacoComplemento1 + 1, pstrNumero.Length - intEspacoComplemento1 - 1).Trim()
+                        pstrNumero = Microsoft.VisualBasic.Left(pstrNumero, intEspacoComplemento1 - 1).Trim()
 
                     Else
 
