@@ -348,7 +348,7 @@ Public Class ComumDAL
 
                             blnTipoComplemento1 = False
 
-                            If InStr(1, pstrNumero, " NRO") > 0 Or InStr(1, pstrNumero, "KM") > 0 Or InStr(1, pstrNumero, " N ") > 0 Or InStr(1, pstrNumero, "NÂ°") > 0 Or InStr(1, pstrNumero, "NÂº") > 0 Then
+                            If InStr(1, pstrNumero, "NRO") > 0 Or InStr(1, pstrNumero, "KM") > 0 Or InStr(1, pstrNumero, " N ") > 0 Or InStr(1, pstrNumero, "NÂ°") > 0 Or InStr(1, pstrNumero, "NÂº") > 0 Then
                                 blnTipoComplemento1 = True
                             End If
 
