@@ -69,6 +69,7 @@ Public Class BancoTestes
     <InlineData("ROD BR 101 KM 30", "ROD", "BR 101", "KM 30", "")>
     <InlineData("RUA 7 DE SETEMBRO S/N", "R", "7 DE SETEMBRO", "S/N", "")>
     <InlineData("RUA DAS FLORES - 45", "R", "DAS FLORES", "45", "")>
+    <InlineData("JOAO PESSOA 100", Nothing, "JOAO PESSOA", "100", "")>
     <InlineData("RUA", "R", "", "", "")>
     Public Sub SeparaEnderecoPorMarcador(pstrEndereco As String, pstrTipo As String, pstrLogradouro As String, pstrNumero As String, pstrComplemento As String)
         Dim strTipo As String = "", strLogradouro As String = "", strNumero As String = "", strComplemento As String = ""

@@ -236,11 +236,11 @@ Public Class ComumDAL
 
                         If InStr(1, "0123456789", pstrLogradouro.Substring(intPosicao, 1)) > 0 Then
                             intPosicaoPrimeiroEspaco = intPosicao - 1
-                            ' The same digit is searched again in the full upper-cased address,
-                            ' and 1 is subtracted. In "RUA A 100" that gives 5, so the number
-                            ' block below keeps the last 4 characters, " 100", which trims to
-                            ' "100".
-                            intEspacoComplemento = pstrEndereco.ToUpper.IndexOf(pstrLogradouro.Substring(intPosicao, 1)) - 1
+                            ' The same digit is searched again in the full upper-cased address.
+                            ' Its 0-based index is the 1-based position of the space before it,
+                            ' as the markers above give. In "RUA A 100" that gives 6, so the
+                            ' number block below keeps the last 3 characters, "100".
+                            intEspacoComplemento = pstrEndereco.ToUpper.IndexOf(pstrLogradouro.Substring(intPosicao, 1))
                             Exit For
                         End If
 
