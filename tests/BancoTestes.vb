@@ -68,7 +68,7 @@ Public Class BancoTestes
     <InlineData("AV BRASIL NRO 500 SALA 2", "AV", "BRASIL 500", "500", "SALA 2")>
     <InlineData("ROD BR 101 KM 30", "ROD", "BR 101", "KM 30", "")>
     <InlineData("RUA 7 DE SETEMBRO S/N", "R", "7 DE SETEMBRO", "S/N", "")>
-    <InlineData("RUA DAS FLORES - 45", "R", "DAS FLORES", "45", "")>
+    <InlineData("CALCADA DAS FLORES - 45", "CALC", "DAS FLORES", "45", "")>
     <InlineData("JOAO PESSOA 100", Nothing, "JOAO PESSOA", "100", "")>
     <InlineData("RUA", "R", "", "", "")>
     Public Sub SeparaEnderecoPorMarcador(pstrEndereco As String, pstrTipo As String, pstrLogradouro As String, pstrNumero As String, pstrComplemento As String)

@@ -1290,7 +1290,7 @@ Public Class ComumDAL
             ElseIf strTipo.Trim() = "ESTR" Or strTipo.Trim() = "ESTR." Or strTipo.Trim() = "EST" Or strTipo.Trim() = "EST." Or Microsoft.VisualBasic.Left(strTipo, 7) = "ESTRADA" Then
                 strTipo = "Estrada"
             ElseIf strTipo.Trim() = "CALC" Or strTipo.Trim() = "CALC." Or strTipo.Trim() = "CALÃ‡" Or strTipo.Trim() = "CALÃ‡." Or Microsoft.VisualBasic.Left(strTipo, 7) = "CALÃ‡ADA" Or Microsoft.VisualBasic.Left(strTipo, 3) = "CAL" Then
-                strTipo = "CalÃ§ada"
+                strTipo = "Calçada"
             ElseIf strTipo.Trim() = "MARG" Or strTipo.Trim() = "MARG." Or Microsoft.VisualBasic.Left(strTipo, 8) = "MARGINAL" Or Microsoft.VisualBasic.Left(strTipo, 3) = "MAR" Then
                 strTipo = "Marginal"
             ElseIf strTipo.Trim() = "TRAV" Or strTipo.Trim() = "TRAV." Or Microsoft.VisualBasic.Left(strTipo, 8) = "TRAVESSA" Or Microsoft.VisualBasic.Left(strTipo, 3) = "TRA" Then
