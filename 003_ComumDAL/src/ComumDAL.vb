@@ -180,10 +180,10 @@ Public Class ComumDAL
 
                 If InStr(1, pstrLogradouro, ",") > 0 Then
 
-                    ' Both positions are 1-based InStr results. The first is measured in the
-                    ' street text and used to cut it. The second is measured in the full address
-                    ' and used to find where the number starts.
-                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, ",")
+                    ' Both positions are 1-based InStr results. The first, less one, is the
+                    ' length of the street text before the comma. The second is measured in the
+                    ' full address and used to find where the number starts.
+                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, ",") - 1
                     intEspacoComplemento = InStr(1, pstrEndereco, ",")
 
                     blnTipoComplemento = True
@@ -222,7 +222,7 @@ Public Class ComumDAL
 
                 ElseIf InStr(1, pstrLogradouro, "-") > 0 Then
 
-                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, "-")
+                    intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, "-") - 1
                     intEspacoComplemento = InStr(1, pstrEndereco, "-")
                     blnTipoComplemento = True
 
@@ -236,11 +236,11 @@ Public Class ComumDAL
 
                         If InStr(1, "0123456789", pstrLogradouro.Substring(intPosicao, 1)) > 0 Then
                             intPosicaoPrimeiroEspaco = intPosicao - 1
-                            ' The same digit is searched again in the full upper-cased address,
-                            ' and 1 is subtracted. In "RUA A 100" that gives 5, so the number
-                            ' block below keeps the last 4 characters, " 100", which trims to
-                            ' "100".
-                            intEspacoComplemento = pstrEndereco.ToUpper.IndexOf(pstrLogradouro.Substring(intPosicao, 1)) - 1
+                            ' The same digit is searched again in the full upper-cased address.
+                            ' Its 0-based index is the 1-based position of the space before it,
+                            ' as the markers above give. In "RUA A 100" that gives 6, so the
+                            ' number block below keeps the last 3 characters, "100".
+                            intEspacoComplemento = pstrEndereco.ToUpper.IndexOf(pstrLogradouro.Substring(intPosicao, 1))
                             Exit For
                         End If
 
@@ -314,8 +314,8 @@ Public Class ComumDAL
 
                     If Not pstrNumero.Length = intEspacoComplemento1 Then
 
-                        pstrNumero = pstrNumero.Substring(intEspacoComplemento1 + 1, pstrNumero.Length - intEspacoComplemento1 - 1).Trim()
-                        pstrComplemento = Microsoft.VisualBasic.Left(pstrNumero, intEspacoComplemento1 - 1).Trim()
+                        pstrComplemento = pstrNumero.Substring(intEspacoComplemento1 + 1, pstrNumero.Length - intEspacoComplemento1 - 1).Trim()
+                        pstrNumero = Microsoft.VisualBasic.Left(pstrNumero, intEspacoComplemento1 - 1).Trim()
 
                     Else
 
@@ -348,7 +348,7 @@ Public Class ComumDAL
 
                             blnTipoComplemento1 = False
 
-                            If InStr(1, pstrNumero, " NRO") > 0 Or InStr(1, pstrNumero, "KM") > 0 Or InStr(1, pstrNumero, " N ") > 0 Or InStr(1, pstrNumero, "NÂ°") > 0 Or InStr(1, pstrNumero, "NÂº") > 0 Then
+                            If InStr(1, pstrNumero, "NRO") > 0 Or InStr(1, pstrNumero, "KM") > 0 Or InStr(1, pstrNumero, " N ") > 0 Or InStr(1, pstrNumero, "NÂ°") > 0 Or InStr(1, pstrNumero, "NÂº") > 0 Then
                                 blnTipoComplemento1 = True
                             End If
 
@@ -1290,7 +1290,7 @@ Public Class ComumDAL
             ElseIf strTipo.Trim() = "ESTR" Or strTipo.Trim() = "ESTR." Or strTipo.Trim() = "EST" Or strTipo.Trim() = "EST." Or Microsoft.VisualBasic.Left(strTipo, 7) = "ESTRADA" Then
                 strTipo = "Estrada"
             ElseIf strTipo.Trim() = "CALC" Or strTipo.Trim() = "CALC." Or strTipo.Trim() = "CALÃ‡" Or strTipo.Trim() = "CALÃ‡." Or Microsoft.VisualBasic.Left(strTipo, 7) = "CALÃ‡ADA" Or Microsoft.VisualBasic.Left(strTipo, 3) = "CAL" Then
-                strTipo = "CalÃ§ada"
+                strTipo = "Calçada"
             ElseIf strTipo.Trim() = "MARG" Or strTipo.Trim() = "MARG." Or Microsoft.VisualBasic.Left(strTipo, 8) = "MARGINAL" Or Microsoft.VisualBasic.Left(strTipo, 3) = "MAR" Then
                 strTipo = "Marginal"
             ElseIf strTipo.Trim() = "TRAV" Or strTipo.Trim() = "TRAV." Or Microsoft.VisualBasic.Left(strTipo, 8) = "TRAVESSA" Or Microsoft.VisualBasic.Left(strTipo, 3) = "TRA" Then
