@@ -358,6 +358,7 @@ Public Class ComumTestes
         Assert.Matches("^[0-9]{24}$", strSenha)
         Assert.Equal(strSenha, objCrypto.EnCryptografa("senha123"))
         Assert.NotEqual(strSenha, objCrypto.EnCryptografa("senha124"))
+        Assert.Matches("^[0-9]{6}$", objCrypto.EnCryptografa("ok"))
     End Sub
 
     <Fact>

@@ -13,7 +13,7 @@ Public Class CryptografiaDAL
         Dim i As Integer
         Dim strTmp As String = String.Empty
         Dim strResultado As String = String.Empty
-        For i = 1 To pstrTexto.Trim().Length
+        For i = 1 To pstrTexto.Length
             strTmp = "000" & Asc(pstrTexto.Substring(i - 1, 1)).ToString
             strResultado += strTmp.Substring(strTmp.Length - 3)
         Next
