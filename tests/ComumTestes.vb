@@ -149,6 +149,8 @@ Public Class ComumTestes
     <InlineData(EnuMascara.CondicaoPagamento, "5", "Nenhuma")>
     <InlineData(EnuMascara.TelefoneCelular, "12345678", "1234-5678")>
     <InlineData(EnuMascara.TelefoneCelular, "912345678", "91234-5678")>
+    <InlineData(EnuMascara.TelefoneCelular, "1112345678", "11 1234-5678")>
+    <InlineData(EnuMascara.TelefoneCelular, "11912345678", "11 91234-5678")>
     <InlineData(EnuMascara.NumeroCNH, "01022024 x", "01/02/2024")>
     <InlineData(EnuMascara.Moeda, Nothing, "")>
     Public Sub ToMask(penuMascara As EnuMascara, pobjConteudo As Object, pstrEsperado As String)

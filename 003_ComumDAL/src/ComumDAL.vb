@@ -1904,9 +1904,9 @@ Public Class ComumDAL
                         ElseIf strConteudoFormatado.Length = 9 Then
                             strConteudoFormatado = pobjConteudo.ToString().Insert(5, "-")
                         ElseIf strConteudoFormatado.Length = 10 Then
-                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(4, "-")
+                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(7, "-")
                         ElseIf strConteudoFormatado.Length = 11 Then
-                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(5, "-")
+                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(8, "-")
                         End If
 
                     ElseIf penuMascara = EnuMascara.NumeroCNH Then
