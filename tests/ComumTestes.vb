@@ -317,7 +317,7 @@ Public Class ComumTestes
     <Fact>
     Public Sub CompactaArquivoZip()
         Dim strZip As String = Path.Combine(strPasta, "notas.zip")
-        Dim strNota As String = Arquivo("nota1.xml", "<nota>1</nota>")
+        Dim strNota As String = Arquivo("nota1.xml", "<nota>ação</nota>")
         Directory.CreateDirectory(Path.Combine(strPasta, "sub"))
         objComum.CompactaArquivoZip(strZip, strNota, True)
         objComum.CompactaArquivoZip(strZip, Arquivo(Path.Combine("sub", "nota2.xml"), "<nota>2</nota>"), True)
@@ -326,7 +326,7 @@ Public Class ComumTestes
         Using zip As ZipArchive = ZipFile.OpenRead(strZip)
             Assert.Equal({"nota1.xml", "nota2.xml"}, zip.Entries.Select(Function(e) e.FullName))
             Using lei As New StreamReader(zip.GetEntry("nota1.xml").Open())
-                Assert.Equal("<nota>1</nota>", lei.ReadToEnd())
+                Assert.Equal("<nota>ação</nota>", lei.ReadToEnd())
             End Using
         End Using
     End Sub

@@ -2536,7 +2536,6 @@ Public Class ComumDAL
             Dim i As Int32 = 0
             Dim QuantLidos As Int64 = 0
             Dim bytes() As Byte
-            Dim Texto As String
             Dim blnCriaEntry As Boolean = True
 
             ' If the archive is missing, a zero-length file is created. ZipArchive in Update mode
@@ -2573,7 +2572,7 @@ Public Class ComumDAL
                         ' The entry is named from fi.Name, so the source folder path is dropped
                         ' and the file goes to the root of the archive.
                         Dim zipentry As ZipArchiveEntry = zip.CreateEntry(fi.Name)
-                        Using writer As StreamWriter = New StreamWriter(zipentry.Open(), System.Text.Encoding.Default)
+                        Using writer As Stream = zipentry.Open()
                             ' The buffer is sized from the stream length, and CInt limits the size
                             ' to the Int32 range. A zero-length file gives an empty array, and the
                             ' loop below exits on its first read.
@@ -2588,10 +2587,7 @@ Public Class ComumDAL
                                 End If
                                 QuantLidos += 1
                             Loop
-                            ' The bytes are decoded with Encoding.Default, the same encoding the
-                            ' writer uses to write them back into the entry.
-                            Texto = System.Text.Encoding.Default.GetString(bytes).ToString()
-                            writer.Write(Texto)
+                            writer.Write(bytes, 0, bytes.Length)
                             QuantLidos = 0
                         End Using
                     End Using
