@@ -323,6 +323,8 @@ Public Class ComumTestes
         objComum.CompactaArquivoZip(strZip, Arquivo(Path.Combine("sub", "nota2.xml"), "<nota>2</nota>"), True)
         objComum.CompactaArquivoZip(strZip, strNota, False)
         Assert.Equal("Já existe esse arquivo!", Assert.Throws(Of Exception)(Sub() objComum.CompactaArquivoZip(strZip, strNota, True)).Message)
+        Using fs As FileStream = File.Open(strNota, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
         Using zip As ZipArchive = ZipFile.OpenRead(strZip)
             Assert.Equal({"nota1.xml", "nota2.xml"}, zip.Entries.Select(Function(e) e.FullName))
             Using lei As New StreamReader(zip.GetEntry("nota1.xml").Open())

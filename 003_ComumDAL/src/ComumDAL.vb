@@ -2529,8 +2529,8 @@ Public Class ComumDAL
     Public Sub CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean) Implements IComum.CompactaArquivoZip
         Try
             ' The source is opened before the archive is touched, so a missing source file fails
-            ' before any zip file is created. This stream is closed only on the path that reaches
-            ' fs.Close.
+            ' before any zip file is created. An error other than the duplicate below leaves this
+            ' stream open.
             Dim fs As FileStream = New FileStream(pstrArquivo, FileMode.Open, FileAccess.Read)
             Dim fi As FileInfo = New FileInfo(pstrArquivo)
             Dim i As Int32 = 0
@@ -2596,6 +2596,7 @@ Public Class ComumDAL
                 ' On a duplicate with pblnAlerta False, nothing is written and the method returns
                 ' normally.
                 If pblnAlerta Then
+                    fs.Close()
                     Throw New Exception("Já existe esse arquivo!")
                 End If
             End If
