@@ -401,6 +401,7 @@ Public Class ComumEstadoTestes
             objComum.CriaDiretorioImagens()
             Dim strImagens As String = objComum.RetornaDiretorioImagens()
             Assert.EndsWith("Imagens\erp", strImagens)
+            Assert.True(Directory.Exists(strImagens))
         Finally
             Directory.SetCurrentDirectory(strAnterior)
             ' Mono keeps the backslashes in the folder names, and its Directory.Delete cannot find them.

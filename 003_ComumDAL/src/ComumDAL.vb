@@ -2057,7 +2057,7 @@ Public Class ComumDAL
         End If
 
         ' One subfolder per database name keeps images of different databases apart.
-        diretorio = New DirectoryInfo(strCaminho & "\" & DataBase.Modelo.DataBaseInfo.BancoDados)
+        diretorio = New DirectoryInfo(strCaminho & DataBase.Modelo.DataBaseInfo.BancoDados)
 
         If Not diretorio.Exists Then
             diretorio.Create()
