@@ -1904,9 +1904,9 @@ Public Class ComumDAL
                         ElseIf strConteudoFormatado.Length = 9 Then
                             strConteudoFormatado = pobjConteudo.ToString().Insert(5, "-")
                         ElseIf strConteudoFormatado.Length = 10 Then
-                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(4, "-")
+                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(7, "-")
                         ElseIf strConteudoFormatado.Length = 11 Then
-                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(5, "-")
+                            strConteudoFormatado = pobjConteudo.ToString().Insert(2, " ").Insert(8, "-")
                         End If
 
                     ElseIf penuMascara = EnuMascara.NumeroCNH Then
@@ -2057,7 +2057,7 @@ Public Class ComumDAL
         End If
 
         ' One subfolder per database name keeps images of different databases apart.
-        diretorio = New DirectoryInfo(strCaminho & "\" & DataBase.Modelo.DataBaseInfo.BancoDados)
+        diretorio = New DirectoryInfo(strCaminho & DataBase.Modelo.DataBaseInfo.BancoDados)
 
         If Not diretorio.Exists Then
             diretorio.Create()
@@ -2529,14 +2529,13 @@ Public Class ComumDAL
     Public Sub CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean) Implements IComum.CompactaArquivoZip
         Try
             ' The source is opened before the archive is touched, so a missing source file fails
-            ' before any zip file is created. This stream is closed only on the path that reaches
-            ' fs.Close.
+            ' before any zip file is created. An error other than the duplicate below leaves this
+            ' stream open.
             Dim fs As FileStream = New FileStream(pstrArquivo, FileMode.Open, FileAccess.Read)
             Dim fi As FileInfo = New FileInfo(pstrArquivo)
             Dim i As Int32 = 0
             Dim QuantLidos As Int64 = 0
             Dim bytes() As Byte
-            Dim Texto As String
             Dim blnCriaEntry As Boolean = True
 
             ' If the archive is missing, a zero-length file is created. ZipArchive in Update mode
@@ -2573,7 +2572,7 @@ Public Class ComumDAL
                         ' The entry is named from fi.Name, so the source folder path is dropped
                         ' and the file goes to the root of the archive.
                         Dim zipentry As ZipArchiveEntry = zip.CreateEntry(fi.Name)
-                        Using writer As StreamWriter = New StreamWriter(zipentry.Open(), System.Text.Encoding.Default)
+                        Using writer As Stream = zipentry.Open()
                             ' The buffer is sized from the stream length, and CInt limits the size
                             ' to the Int32 range. A zero-length file gives an empty array, and the
                             ' loop below exits on its first read.
@@ -2588,10 +2587,7 @@ Public Class ComumDAL
                                 End If
                                 QuantLidos += 1
                             Loop
-                            ' The bytes are decoded with Encoding.Default, the same encoding the
-                            ' writer uses to write them back into the entry.
-                            Texto = System.Text.Encoding.Default.GetString(bytes).ToString()
-                            writer.Write(Texto)
+                            writer.Write(bytes, 0, bytes.Length)
                             QuantLidos = 0
                         End Using
                     End Using
@@ -2600,6 +2596,7 @@ Public Class ComumDAL
                 ' On a duplicate with pblnAlerta False, nothing is written and the method returns
                 ' normally.
                 If pblnAlerta Then
+                    fs.Close()
                     Throw New Exception("Já existe esse arquivo!")
                 End If
             End If
