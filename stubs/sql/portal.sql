@@ -1,4 +1,4 @@
--- Stands in for the BuddyWeb Portal's database (connection "Portal"), which PortalDAL reads
+-- Stands in for the portal's database (connection "Portal"), which PortalDAL reads
 -- through DataBaseBLL. Only the tables and columns its SQL names; no rows. Emission dates are
 -- DATE, so the 'yyyy-MM-dd' literals of ToSQL take whole days.
 
