@@ -27,7 +27,7 @@ Public Class AgenteDAL
     REM ########################################################################################################################################################################
 
     'URL de comunicação com a API
-    Private strUrlApiBase As String = "https://www.bririlix.com.br/webapi"
+    Private strUrlApiBase As String = ConfigurationManager.AppSettings("UrlApiBase")
 
     Private objComum As New ComumDAL
 
@@ -1208,7 +1208,7 @@ Public Class AgenteDAL
                     For intSistemas As Integer = 0 To pConexao.InfoAtualizacao.ListInfoSistema.Count - 1
 
                         Dim strNomeArquivo As String = String.Empty
-                        Dim strUrlDownload As String = "https://downloads.bririlix.com.br/downloads/"
+                        Dim strUrlDownload As String = ConfigurationManager.AppSettings("UrlDownloads")
                         Dim lstInfo As List(Of String) = New List(Of String)
 
                         Dim objRequest As HttpWebRequest = WebRequest.Create(strUrlDownload)
@@ -1233,7 +1233,7 @@ Public Class AgenteDAL
 
                         Dim lstInfoWeb As List(Of String) = New List(Of String)
 
-                        strUrlDownload = "https://downloads.bririlix.com.br/downloads/buddyweb/"
+                        strUrlDownload = ConfigurationManager.AppSettings("UrlDownloadsBuddyWeb")
 
                         objRequest = WebRequest.Create(strUrlDownload)
                         objRequest.Method = "GET"
@@ -1271,7 +1271,7 @@ Public Class AgenteDAL
                                         If dteDataUltima <= dteDataHora And dteDataHora < DateTime.Now Then
                                             dteDataUltima = dteDataHora
                                             strNomeArquivo = RetornaNomeArquivo(Convert.ToString(lstInfo(a)))
-                                            strUrlDownload = "https://downloads.bririlix.com.br/downloads/"
+                                            strUrlDownload = ConfigurationManager.AppSettings("UrlDownloads")
                                         End If
 
                                     End If
@@ -1303,7 +1303,7 @@ Public Class AgenteDAL
 
                                             strNomeArquivo = RetornaNomeArquivo(Convert.ToString(lstInfoWeb(a)))
 
-                                            strUrlDownload = "https://downloads.bririlix.com.br/downloads/buddyweb/"
+                                            strUrlDownload = ConfigurationManager.AppSettings("UrlDownloadsBuddyWeb")
 
                                         End If
 
