@@ -1,0 +1,130 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Reflection.Emit
+Imports Agente.DAL
+Imports Agente.Modelo
+Imports Comum.Modelo
+Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
+
+''' <summary>
+''' The agent's jobs, against the stand-ins (nginx started by stubs/web/inicia.sh, the host programs
+''' of stubs/programas), and the rules of its schedule. Each test has its own install folder,
+''' &lt;temp&gt;/IxsaTro, with the agent's folder Agente inside it.
+''' </summary>
+<Collection("Estado compartilhado")>
+Public Class AgenteTestes
+    Implements IDisposable
+
+    Private ReadOnly objAgente As New AgenteDAL
+    Private ReadOnly strRaiz As String = Path.Combine(Path.GetTempPath, Path.GetRandomFileName)
+    Private ReadOnly strInstalacao As String = Path.Combine(strRaiz, "IxsaTro")
+    Private ReadOnly strAgente As String = Directory.CreateDirectory(Path.Combine(strInstalacao, "Agente")).FullName
+    Private ReadOnly strDiretorio As String = Environment.CurrentDirectory
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = strDiretorio
+        SistemaAgenteInfo.GeraLog = False
+        Directory.Delete(strRaiz, True)
+    End Sub
+
+    ''' <summary>
+    ''' Copies the host programs' stand-in to pstrDestino in the install folder.
+    ''' </summary>
+    Private Function Instala(pstrDestino As String) As String
+        Dim strArquivo As String = Path.Combine(strInstalacao, pstrDestino)
+        Directory.CreateDirectory(Path.GetDirectoryName(strArquivo))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Registra.exe"), strArquivo)
+        Return strArquivo
+    End Function
+
+    ''' <summary>
+    ''' Runs pstrMetodo of AgenteDAL with pParametros in a process of its own, whose program is
+    ''' Agente.UI.Windows.exe in the agent's folder: Application.StartupPath is the folder of the
+    ''' process's program. WinRAR is registered there, in a registry of the test's own, when pstrWinRar
+    ''' is given.
+    ''' </summary>
+    Private Sub Executa(pstrWinRar As String, pstrMetodo As String, ParamArray pParametros() As Object)
+        File.WriteAllText(Path.Combine(strAgente, "parametros.json"), JsonConvert.SerializeObject(pParametros))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Testes.dll.config"), Path.Combine(strAgente, "Agente.UI.Windows.exe.config"))
+        Dim objAssembly As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Agente.UI.Windows"), AssemblyBuilderAccess.Save, strAgente)
+        Dim objTipo As TypeBuilder = objAssembly.DefineDynamicModule("Agente.UI.Windows", "Agente.UI.Windows.exe").DefineType("Programa")
+        Dim objMain As MethodBuilder = objTipo.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, Nothing, {GetType(String())})
+        Dim objIL As ILGenerator = objMain.GetILGenerator
+        objIL.Emit(OpCodes.Ldarg_0)
+        objIL.Emit(OpCodes.Call, GetType(AgenteTestes).GetMethod("Filho"))
+        objIL.Emit(OpCodes.Ret)
+        objTipo.CreateType()
+        objAssembly.SetEntryPoint(objMain)
+        objAssembly.Save("Agente.UI.Windows.exe")
+        Dim objInfo As New ProcessStartInfo("mono", Path.Combine(strAgente, "Agente.UI.Windows.exe") & " " & pstrMetodo & " " & pstrWinRar) With {.UseShellExecute = False, .WorkingDirectory = strAgente, .RedirectStandardError = True}
+        objInfo.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
+        objInfo.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(strRaiz, "Registro")
+        Using objProcesso As Process = Process.Start(objInfo)
+            Dim strErro As String = objProcesso.StandardError.ReadToEnd
+            objProcesso.WaitForExit()
+            Assert.True(objProcesso.ExitCode = 0, strErro)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The program of the process that Executa starts.
+    ''' </summary>
+    Public Shared Sub Filho(pArgumentos() As String)
+        SistemaAgenteInfo.GeraLog = True
+        If pArgumentos.Length > 1 Then Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("WinRAR\Shell\Open\Command").SetValue("", """" & pArgumentos(1) & """ ""%1""")
+        Dim objMetodo As MethodInfo = GetType(AgenteDAL).GetMethod(pArgumentos(0))
+        Dim arrParametros As JArray = JArray.Parse(File.ReadAllText("parametros.json"))
+        objMetodo.Invoke(New AgenteDAL, objMetodo.GetParameters.Select(Function(p) arrParametros(p.Position).ToObject(p.ParameterType)).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub Logs()
+        Environment.CurrentDirectory = strAgente
+        SistemaAgenteInfo.GeraLog = True
+        Dim lstLog As New List(Of LogInfo)
+        objAgente.GeraLog(lstLog, "Primeira")
+        objAgente.EscreveLog(lstLog, EnuLogExtensao.Texto)
+        objAgente.EscreveLog("Segunda")
+        objAgente.EscreveLog("Terceira")
+        Dim strLog As String = Path.Combine(strInstalacao, "Log")
+        Assert.EndsWith("] Primeira" & vbCrLf & vbCrLf, File.ReadAllText(Directory.GetFiles(strLog, "*.txt").Single))
+        Assert.Equal({"Segunda", "Terceira"}, JsonConvert.DeserializeObject(Of List(Of LogInfo))(File.ReadAllText(Directory.GetFiles(strLog, "*.log").Single)).Select(Function(o) o.Mensagem))
+    End Sub
+
+    <Fact>
+    Public Sub ExportaConfiguracoes()
+        Dim strArquivo As String = Path.Combine(strRaiz, "configuracoes.json")
+        File.WriteAllText(strArquivo, "anterior")
+        objAgente.ExportaConfiguracoes(New ConfiguracoesInfo With {.Cnpj = "11222333000181", .ListInfoConexao = New List(Of ConfiguracoesConexaoInfo) From {New ConfiguracoesConexaoInfo With {.Servidor = "localhost"}}}, strArquivo)
+        Assert.Equal("localhost", JsonConvert.DeserializeObject(Of ConfiguracoesInfo)(File.ReadAllText(strArquivo)).ListInfoConexao(0).Servidor)
+    End Sub
+
+    <Fact>
+    Public Sub ApagaExecutaveis()
+        Instala("Agente/Outro.exe")
+        Instala("Agente/Biblioteca.dll")
+        Instala("Agente/Aplicativos/Importacao.UI.Windows.exe")
+        Executa(String.Empty, "ApagaExecutaveis")
+        Assert.Equal({"Agente.UI.Windows.exe"}, Directory.GetFiles(strAgente, "*.exe").Select(AddressOf Path.GetFileName))
+        Assert.True(File.Exists(Path.Combine(strAgente, "Biblioteca.dll")) And File.Exists(Path.Combine(strAgente, "Aplicativos", "Importacao.UI.Windows.exe")))
+    End Sub
+
+    <Fact>
+    Public Sub VerificaSeChegouAHora()
+        Dim strHoje As String = Now.ToString("dd/MM/yyyy")
+        Assert.True(objAgente.VerificaSeChegouAHora(strHoje, Now.ToString("HH:mm:ss")))
+        Assert.True(objAgente.VerificaSeChegouAHora(strHoje, Now.AddMinutes(-1).ToString("HH:mm")))
+        Assert.False(objAgente.VerificaSeChegouAHora(strHoje, Now.AddMinutes(-2).ToString("HH:mm:ss")))
+        Assert.False(objAgente.VerificaSeChegouAHora(Now.AddDays(1).ToString("dd/MM/yyyy"), Now.ToString("HH:mm:ss")))
+    End Sub
+
+    <Fact>
+    Public Sub ToMask()
+        Assert.Equal("11.222.333/0001-81", objAgente.ToMask(EnuMascaraGrid.Cnpj, "11222333000181"))
+        Assert.Equal("30 segundos", objAgente.ToMask(EnuMascaraGrid.TempoBusca, 30000))
+        Assert.Equal("2 minuto(s) e 30 segundo(s)", objAgente.ToMask(EnuMascaraGrid.TempoBusca, 150000))
+        Assert.Equal("1 hora(s) e 30 minuto(s)", objAgente.ToMask(EnuMascaraGrid.TempoBusca, 5400000))
+    End Sub
+
+End Class
