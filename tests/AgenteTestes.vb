@@ -21,6 +21,7 @@ Public Class AgenteTestes
     Private ReadOnly strInstalacao As String = Path.Combine(strRaiz, "IxsaTro")
     Private ReadOnly strAgente As String = Directory.CreateDirectory(Path.Combine(strInstalacao, "Agente")).FullName
     Private ReadOnly strDiretorio As String = Environment.CurrentDirectory
+    Private ReadOnly objConexao As New ConfiguracoesConexaoInfo With {.Servidor = "localhost", .Porta = "3306", .Usuario = "agente", .Senha = "segredo", .BancoDeDados = "erp"}
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.CurrentDirectory = strDiretorio
@@ -36,6 +37,18 @@ Public Class AgenteTestes
         Directory.CreateDirectory(Path.GetDirectoryName(strArquivo))
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Registra.exe"), strArquivo)
         Return strArquivo
+    End Function
+
+    ''' <summary>
+    ''' What the stand-in at pstrDestino recorded, waited for when it runs on its own.
+    ''' </summary>
+    Private Function Registro(pstrDestino As String) As String
+        Dim strArquivo As String = Path.ChangeExtension(Path.Combine(strInstalacao, pstrDestino), ".txt")
+        For i As Integer = 1 To 100
+            If File.Exists(strArquivo) Then Return File.ReadAllText(strArquivo)
+            Threading.Thread.Sleep(100)
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -76,6 +89,20 @@ Public Class AgenteTestes
         Dim objMetodo As MethodInfo = GetType(AgenteDAL).GetMethod(pArgumentos(0))
         Dim arrParametros As JArray = JArray.Parse(File.ReadAllText("parametros.json"))
         objMetodo.Invoke(New AgenteDAL, objMetodo.GetParameters.Select(Function(p) arrParametros(p.Position).ToObject(p.ParameterType)).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub Importacao()
+        Instala("Agente/Aplicativos/Importacao.UI.Windows.exe")
+        Executa(String.Empty, "Importacao", objConexao, New ConfiguracoesImportacaoProjetoInfo With {.Projeto = "NFe", .PastaLeitura = "/xml/entrada"})
+        Assert.Equal("|tipoimportacao=1 |server=localhost|porta=3306|usuario=agente|senha=segredo|bancodados=erp |automatica=true|arquivo=/xml/entrada|geralog=true|agentelog=true" & vbLf, Registro("Agente/Aplicativos/Importacao.UI.Windows.exe"))
+    End Sub
+
+    <Fact>
+    Public Sub Declaracao()
+        Instala("Agente/Aplicativos/Declaracao.UI.Windows.exe")
+        Executa(String.Empty, "Declaracao", objConexao, New ConfiguracoesDeclaracaoProjetoInfo With {.Projeto = "REINF", .Usuario = "ana", .Empresa = "12", .Competencia = "112026"})
+        Assert.Equal("|tipoimportacao=1 |server=localhost|porta=3306|usuario=agente|senha=segredo|bancodados=erp |usuariosistema=ana|competencia=112026|automatica=true|inscricao=12|usuariobririlix=false|geralog=true|agentelog=true" & vbLf, Registro("Agente/Aplicativos/Declaracao.UI.Windows.exe"))
     End Sub
 
     <Fact>

@@ -1720,7 +1720,7 @@ Public Class AgenteDAL
                 strParametros = CStr(strParametros & "|geralog=true|agentelog=true")
             End If
 
-            If File.Exists(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe ") Then
+            If File.Exists(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe") Then
                 Shell(CStr(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe " & strParametros), AppWinStyle.MinimizedFocus, False)
             End If
 
@@ -1808,7 +1808,7 @@ Public Class AgenteDAL
                 strParametros = CStr(strParametros & "|geralog=true|agentelog=true")
             End If
 
-            If File.Exists(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe ") Then
+            If File.Exists(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe") Then
                 Shell(CStr(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe " & strParametros), AppWinStyle.MinimizedFocus, False)
             End If
 
