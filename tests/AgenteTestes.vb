@@ -91,6 +91,30 @@ Public Class AgenteTestes
         objMetodo.Invoke(New AgenteDAL, objMetodo.GetParameters.Select(Function(p) arrParametros(p.Position).ToObject(p.ParameterType)).ToArray)
     End Sub
 
+    ''' <summary>
+    ''' The connection whose systems are to be updated, in the install folder.
+    ''' </summary>
+    Private Function Atualizar(ParamArray pSistemas() As String) As ConfiguracoesConexaoInfo
+        objConexao.InfoAtualizacao = New ConfiguracoesAtualizacaoInfo With {.PastaInstalacao = strInstalacao, .ListInfoSistema = pSistemas.Select(Function(s) New ConfiguracoesAtualizacaoSistemaInfo With {.Sistema = s}).ToList}
+        Return objConexao
+    End Function
+
+    <Fact>
+    Public Sub Atualizacao()
+        Dim arrAtualizadores() As String = {"Lalur/lalur.exe", "Fluxo/fluxo.exe", "EscritaFiscal/escritafiscal.exe"}
+        For Each strAtualizador As String In arrAtualizadores
+            Instala(strAtualizador)
+        Next
+        Executa(Instala("WinRAR/WinRAR.exe"), "Atualizacao", Atualizar("Lalur", "Fluxo", "Escrita"))
+        Assert.Equal({"EscritaWinUpdate202604151200.Exe", "FluxoWinUpdate202603011200.Exe", "LalurWinUpdate202606101200.Exe"}, Directory.GetFiles(Path.Combine(strAgente, "Spool")).Select(AddressOf Path.GetFileName).OrderBy(Function(s) s))
+    End Sub
+
+    <Fact>
+    Public Sub AtualizacaoSemWinRar()
+        Executa(String.Empty, "Atualizacao", Atualizar("Lalur"))
+        Assert.Contains("não existe instalado o WINRAR", File.ReadAllText(Directory.GetFiles(Path.Combine(strInstalacao, "Log")).Single))
+    End Sub
+
     <Fact>
     Public Sub Importacao()
         Instala("Agente/Aplicativos/Importacao.UI.Windows.exe")

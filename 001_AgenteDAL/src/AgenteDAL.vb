@@ -1255,7 +1255,7 @@ Public Class AgenteDAL
 
                         If lstInfo.Count > 0 Then
 
-                            Dim dteDataUltima As DateTime
+                            Dim dteDataUltima As DateTime = DateTime.MinValue
 
                             For a As Integer = 0 To lstInfo.Count - 1
 
@@ -1284,7 +1284,7 @@ Public Class AgenteDAL
 
                         If lstInfoWeb.Count > 0 Then
 
-                            Dim dteDataUltima As DateTime
+                            Dim dteDataUltima As DateTime = DateTime.MinValue
 
                             For a As Integer = 0 To lstInfoWeb.Count - 1
 
