@@ -107,6 +107,10 @@ Public Class AgenteTestes
         Next
         Executa(Instala("WinRAR/WinRAR.exe"), "Atualizacao", Atualizar("Lalur", "Fluxo", "Escrita"))
         Assert.Equal({"EscritaWinUpdate202604151200.Exe", "FluxoWinUpdate202603011200.Exe", "LalurWinUpdate202606101200.Exe"}, Directory.GetFiles(Path.Combine(strAgente, "Spool")).Select(AddressOf Path.GetFileName).OrderBy(Function(s) s))
+        For Each strAtualizador As String In arrAtualizadores
+            Assert.Equal("/silenciosa/geralog" & vbLf & "|server=localhost|porta=3306|usuario=agente|senha=segredo|bancodados=erp" & vbLf, Registro(strAtualizador))
+        Next
+        Assert.False(File.Exists(Path.Combine(strInstalacao, "config_agente.txt")))
     End Sub
 
     <Fact>

@@ -1649,7 +1649,7 @@ Public Class AgenteDAL
             End If
 
             'Executa o ixsatro-update
-            If File.Exists(strExecutavel) Then
+            If File.Exists(RTrim(strExecutavel)) Then
 
                 If File.Exists(pConexao.InfoAtualizacao.PastaInstalacao & "\config_agente.txt") Then File.Delete(pConexao.InfoAtualizacao.PastaInstalacao & "\config_agente.txt")
 
