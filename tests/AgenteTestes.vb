@@ -107,6 +107,7 @@ Public Class AgenteTestes
         Next
         Executa(Instala("WinRAR/WinRAR.exe"), "Atualizacao", Atualizar("Lalur", "Fluxo", "Escrita"))
         Assert.Equal({"EscritaWinUpdate202604151200.Exe", "FluxoWinUpdate202603011200.Exe", "LalurWinUpdate202606101200.Exe"}, Directory.GetFiles(Path.Combine(strAgente, "Spool")).Select(AddressOf Path.GetFileName).OrderBy(Function(s) s))
+        Assert.StartsWith("X ", Registro("WinRAR/WinRAR.exe"))
         For Each strAtualizador As String In arrAtualizadores
             Assert.Equal("/silenciosa/geralog" & vbLf & "|server=localhost|porta=3306|usuario=agente|senha=segredo|bancodados=erp" & vbLf, Registro(strAtualizador))
         Next

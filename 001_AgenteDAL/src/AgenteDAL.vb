@@ -1421,7 +1421,7 @@ Public Class AgenteDAL
             objProcessInfo.FileName = strExecutavel
             objProcessInfo.Arguments = strParametros
             objProcessInfo.WindowStyle = ProcessWindowStyle.Hidden
-            objProcessInfo.WorkingDirectory = strDiretorioExtracao
+            objProcessInfo.WorkingDirectory = Path.GetFullPath(strDiretorioExtracao)
 
             objProcess.StartInfo = objProcessInfo
             objProcess.Start()
