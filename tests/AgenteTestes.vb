@@ -105,7 +105,14 @@ Public Class AgenteTestes
         For Each strAtualizador As String In arrAtualizadores
             Instala(strAtualizador)
         Next
-        Executa(Instala("WinRAR/WinRAR.exe"), "Atualizacao", Atualizar("Lalur", "Fluxo", "Escrita"))
+        Dim strWinRar As String = Instala("WinRAR/WinRAR.exe")
+        ' Other processes keep ending on the machine meanwhile.
+        Dim objOutros As Process = Process.Start("sh", "-c ""while :; do /bin/true; done""")
+        Try
+            Executa(strWinRar, "Atualizacao", Atualizar("Lalur", "Fluxo", "Escrita"))
+        Finally
+            objOutros.Kill()
+        End Try
         Assert.Equal({"EscritaWinUpdate202604151200.Exe", "FluxoWinUpdate202603011200.Exe", "LalurWinUpdate202606101200.Exe"}, Directory.GetFiles(Path.Combine(strAgente, "Spool")).Select(AddressOf Path.GetFileName).OrderBy(Function(s) s))
         Assert.StartsWith("X ", Registro("WinRAR/WinRAR.exe"))
         For Each strAtualizador As String In arrAtualizadores

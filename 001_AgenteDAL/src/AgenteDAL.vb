@@ -1581,6 +1581,9 @@ Public Class AgenteDAL
 
                 For Each itprocess As Process In arProcess
 
+                    'Um processo que termina enquanto a lista é lida não tem mais nome a ler, então é pulado
+                    Try
+
                     'Verifica se o aplicativo é o que importa
                     If Not String.IsNullOrEmpty(arrArquivo(0)) Then
                         If Convert.ToString(itprocess.ProcessName).ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(0)) >= 0 Then
@@ -1605,6 +1608,9 @@ Public Class AgenteDAL
                             itprocess.Kill()
                         End If
                     End If
+
+                    Catch ex As InvalidOperationException
+                    End Try
 
                 Next
 
