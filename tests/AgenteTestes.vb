@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports System.Reflection.Emit
 Imports Agente.DAL
 Imports Agente.Modelo
+Imports AtualizacaoInfo = Agente.Modelo.Atualizacao
 Imports Comum.Modelo
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
@@ -171,6 +172,32 @@ Public Class AgenteTestes
         Executa(String.Empty, "ApagaExecutaveis")
         Assert.Equal({"Agente.UI.Windows.exe"}, Directory.GetFiles(strAgente, "*.exe").Select(AddressOf Path.GetFileName))
         Assert.True(File.Exists(Path.Combine(strAgente, "Biblioteca.dll")) And File.Exists(Path.Combine(strAgente, "Aplicativos", "Importacao.UI.Windows.exe")))
+    End Sub
+
+    ''' <summary>
+    ''' The schedule that MontaConfiguracao, on which BuscaConfiguracoes rests, makes of one update.
+    ''' </summary>
+    Private Function Agenda(pAtualizacao As AtualizacaoInfo) As ConfiguracoesAtualizacaoInfo
+        pAtualizacao.sistema = New List(Of Sistema)
+        Dim objAgentes As New AgentesInfo With {.tarefas = New List(Of Tarefa) From {New Tarefa With {.conexoes = New List(Of Conexao) From {New Conexao With {.atualizacao = New List(Of AtualizacaoInfo) From {pAtualizacao}}}}}}
+        Dim objMetodo As MethodInfo = GetType(AgenteDAL).GetMethod("MontaConfiguracao", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return CType(objMetodo.Invoke(objAgente, {objAgentes}), ConfiguracoesInfo).ListInfoConexao(0).InfoAtualizacao
+    End Function
+
+    <Fact>
+    Public Sub AgendaUmaVez()
+        Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(New AtualizacaoInfo With {.trf_repetir = 0, .trf_datainicio = Now.Date.AddDays(3).AddHours(9.5)})
+        Assert.Equal({Now.AddDays(3).ToString("dd/MM/yyyy"), "09:30:00"}, {objAgenda.Data, objAgenda.Hora})
+        objAgenda = Agenda(New AtualizacaoInfo With {.trf_repetir = 0, .trf_datainicio = Now.Date.AddDays(-3).AddHours(9.5)})
+        Assert.Equal({"", ""}, {objAgenda.Data, objAgenda.Hora})
+    End Sub
+
+    <Fact>
+    Public Sub AgendaDiaria()
+        Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(New AtualizacaoInfo With {.trf_repetir = 1, .trf_datainicio = Now.Date.AddDays(-3).AddHours(22.5)})
+        Assert.Equal({Now.ToString("dd/MM/yyyy"), "22:30:00"}, {objAgenda.Data, objAgenda.Hora})
+        objAgenda = Agenda(New AtualizacaoInfo With {.trf_repetir = 1, .trf_datainicio = Now.Date.AddDays(3).AddHours(22.5)})
+        Assert.Equal({Now.AddDays(3).ToString("dd/MM/yyyy"), "22:30:00"}, {objAgenda.Data, objAgenda.Hora})
     End Sub
 
     <Fact>

@@ -351,7 +351,7 @@ Public Class AgenteDAL
                                 'Verifica se já passou da data de início
                                 If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Now.ToString("dd/MM/yyyy") Then
 
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.Day.ToString & "/0" & Now.Month.ToString & "/" & Now.Year.ToString
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.ToString("dd/MM/yyyy")
                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
 
                                 Else
