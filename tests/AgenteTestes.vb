@@ -184,6 +184,15 @@ Public Class AgenteTestes
         Return CType(objMetodo.Invoke(objAgente, {objAgentes}), ConfiguracoesInfo).ListInfoConexao(0).InfoAtualizacao
     End Function
 
+    ''' <summary>
+    ''' A weekly update on pDia, repeated every pintHoras hours when not 0.
+    ''' </summary>
+    Private Function Semanal(pInicio As Date, pDia As DayOfWeek, pintHoras As Integer) As AtualizacaoInfo
+        Dim objAtualizacao As New AtualizacaoInfo With {.trf_repetir = 2, .trf_datainicio = pInicio, .trf_repetirhora = pintHoras}
+        CallByName(objAtualizacao, "trf_repetir" & {"domingo", "segunda", "terca", "quarta", "quinta", "sexta", "sabado"}(pDia), CallType.Let, True)
+        Return objAtualizacao
+    End Function
+
     <Fact>
     Public Sub AgendaUmaVez()
         Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(New AtualizacaoInfo With {.trf_repetir = 0, .trf_datainicio = Now.Date.AddDays(3).AddHours(9.5)})
@@ -198,6 +207,14 @@ Public Class AgenteTestes
         Assert.Equal({Now.ToString("dd/MM/yyyy"), "22:30:00"}, {objAgenda.Data, objAgenda.Hora})
         objAgenda = Agenda(New AtualizacaoInfo With {.trf_repetir = 1, .trf_datainicio = Now.Date.AddDays(3).AddHours(22.5)})
         Assert.Equal({Now.AddDays(3).ToString("dd/MM/yyyy"), "22:30:00"}, {objAgenda.Data, objAgenda.Hora})
+    End Sub
+
+    <Fact>
+    Public Sub AgendaSemanal()
+        Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(Semanal(Now.Date.AddDays(-10).AddHours(7), Now.DayOfWeek, 0))
+        Assert.Equal({Now.ToString("dd/MM/yyyy"), "07:00:00"}, {objAgenda.Data, objAgenda.Hora})
+        objAgenda = Agenda(Semanal(Now.Date.AddDays(2).AddHours(7), Now.AddDays(5).DayOfWeek, 0))
+        Assert.Equal({Now.AddDays(5).ToString("dd/MM/yyyy"), "07:00:00"}, {objAgenda.Data, objAgenda.Hora})
     End Sub
 
     <Fact>

@@ -405,6 +405,9 @@ Public Class AgenteDAL
 
                                     End If
 
+                                    'Se a hora foi setada, o agendamento é hoje
+                                    If Not String.IsNullOrEmpty(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora) Then .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.ToString("dd/MM/yyyy")
+
                                 Else
 
                                     'Pega a menor data a repetir, a partir da data de início
