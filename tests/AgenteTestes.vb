@@ -213,6 +213,8 @@ Public Class AgenteTestes
     Public Sub AgendaSemanal()
         Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(Semanal(Now.Date.AddDays(-10).AddHours(7), Now.DayOfWeek, 0))
         Assert.Equal({Now.ToString("dd/MM/yyyy"), "07:00:00"}, {objAgenda.Data, objAgenda.Hora})
+        objAgenda = Agenda(Semanal(Now.Date.AddDays(-10).AddHours(7), Now.AddDays(1).DayOfWeek, 4))
+        Assert.Equal({"", ""}, {objAgenda.Data, objAgenda.Hora})
         objAgenda = Agenda(Semanal(Now.Date.AddDays(2).AddHours(7), Now.AddDays(5).DayOfWeek, 0))
         Assert.Equal({Now.AddDays(5).ToString("dd/MM/yyyy"), "07:00:00"}, {objAgenda.Data, objAgenda.Hora})
     End Sub

@@ -444,7 +444,7 @@ Public Class AgenteDAL
                                 Dim intMaximoDeVezes As Int16 = 24
 
                                 'Se tiver repetição por hora, percorre até encontrar uma hora maior ou igual à hora setada no objeto
-                                If pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora > 0 Then
+                                If pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora > 0 And Not String.IsNullOrEmpty(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data) Then
 
                                     Dim arrInfoHoras() As DateTime
 
