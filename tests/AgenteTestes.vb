@@ -193,6 +193,17 @@ Public Class AgenteTestes
         Return objAtualizacao
     End Function
 
+    ''' <summary>
+    ''' A monthly update on the days pDias of the months pMeses (1 to 12).
+    ''' </summary>
+    Private Function Mensal(pInicio As Date, pMeses() As Integer, pDias() As Integer, Optional pintHoras As Integer = 0) As AtualizacaoInfo
+        Dim objAtualizacao As New AtualizacaoInfo With {.trf_repetir = 3, .trf_datainicio = pInicio, .trf_diasmes = pDias.ToList, .trf_repetirhora = pintHoras}
+        For Each intMes As Integer In pMeses
+            CallByName(objAtualizacao, "trf_" & {"janeiro", "fevereiro", "marco", "abril", "maio", "junho", "julho", "agosto", "setembro", "outubro", "novembro", "dezembro"}(intMes - 1), CallType.Let, True)
+        Next
+        Return objAtualizacao
+    End Function
+
     <Fact>
     Public Sub AgendaUmaVez()
         Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(New AtualizacaoInfo With {.trf_repetir = 0, .trf_datainicio = Now.Date.AddDays(3).AddHours(9.5)})
@@ -217,6 +228,13 @@ Public Class AgenteTestes
         Assert.Equal({"", ""}, {objAgenda.Data, objAgenda.Hora})
         objAgenda = Agenda(Semanal(Now.Date.AddDays(2).AddHours(7), Now.AddDays(5).DayOfWeek, 0))
         Assert.Equal({Now.AddDays(5).ToString("dd/MM/yyyy"), "07:00:00"}, {objAgenda.Data, objAgenda.Hora})
+    End Sub
+
+    <Fact>
+    Public Sub AgendaMensal()
+        Dim arrMeses() As Integer = Enumerable.Range(1, 12).ToArray
+        Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), arrMeses, {Now.Day}))
+        Assert.Equal({Now.ToString("dd/MM/yyyy"), "06:00:00"}, {objAgenda.Data, objAgenda.Hora})
     End Sub
 
     <Fact>

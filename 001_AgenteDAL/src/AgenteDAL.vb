@@ -475,7 +475,6 @@ Public Class AgenteDAL
                             ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetir = 3 Then
 
                                 'Pega o dia menor 
-                                If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) >= Convert.ToDateTime(Now.Date.ToString("dd/MM/yyyy").ToString) Then
 
                                     'Verifica se a data de início é maior ou igual ao dia atual
 
@@ -663,8 +662,6 @@ Public Class AgenteDAL
                                         End If
 
                                     End If
-
-                                End If
 
                             End If
 
