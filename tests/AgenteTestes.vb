@@ -235,6 +235,8 @@ Public Class AgenteTestes
         Dim arrMeses() As Integer = Enumerable.Range(1, 12).ToArray
         Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), arrMeses, {Now.Day}))
         Assert.Equal({Now.ToString("dd/MM/yyyy"), "06:00:00"}, {objAgenda.Data, objAgenda.Hora})
+        objAgenda = Agenda(Mensal(Now.Date.AddDays(1).AddHours(6), {1}, {1}))
+        Assert.Equal("01/01/" & (Now.Year + 1), objAgenda.Data)
     End Sub
 
     <Fact>

@@ -539,7 +539,7 @@ Public Class AgenteDAL
                                         'Carrega o total de dias do mês
                                         Dim intDiasMes As Integer = 0
 
-                                        If intMenorMes > 0 Then intDiasMes = DateTime.DaysInMonth(Now.Year, intMenorMes)
+                                        If intMenorMes > 0 Then intDiasMes = DateTime.DaysInMonth(objDataInicial.Year, intMenorMes)
 
                                         'Carrega o primeiro menor dia, a partir do dia do mês do mês do sistema
                                         intMenorDia = 0
@@ -550,7 +550,7 @@ Public Class AgenteDAL
                                             For a1 As Integer = 0 To pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_diasmes.Count - 1
 
                                                 'Caso seja uma data do mês corrente igual ou superior ao mês atual do sistema
-                                                If Convert.ToDateTime(objDataInicial.ToString("dd/MM/" & Now.Year.ToString)) >= Convert.ToDateTime(Now.Date.ToString("dd/MM/" & Now.Year.ToString)) Then
+                                                If Convert.ToDateTime(objDataInicial.ToString("dd/MM/yyyy")) >= Convert.ToDateTime(Now.Date.ToString("dd/MM/" & Now.Year.ToString)) Then
 
                                                     Dim strInfoDiasMes As String = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_diasmes.Item(a1).ToString
 
@@ -559,12 +559,12 @@ Public Class AgenteDAL
                                                     'Verifica se o dia informado não é maior que o total de dias do mês e o dia informado não é maior que o dia da data inicial, se for, então não foi encontrado ainda o dia do mês que deverá inicializar
                                                     If CDbl(strInfoDiasMes) <= intDiasMes Then
 
-                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/" & Now.Year.ToString)) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/" & Now.Year.ToString)) Then
+                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/yyyy")) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/yyyy")) Then
 
-                                                            If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/" & Now.Year.ToString)) Then
+                                                            If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/yyyy")) Then
 
                                                                 'Carrega a variável definitiva dia, mes e ano
-                                                                objDataInicial = Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/" & Now.Year.ToString))
+                                                                objDataInicial = Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/yyyy"))
 
                                                                 'Carrega o dia menor
                                                                 intMenorDia = objDataInicial.Day
@@ -579,13 +579,13 @@ Public Class AgenteDAL
 
                                                         Dim strDiaDefault As String = "01"
                                                         Dim strMesDefault As String = objDataInicial.ToString("MM")
-                                                        Dim objDataSemDia As Date = CDate(strDiaDefault & "/" & strMesDefault & "/" & Now.Year.ToString)
+                                                        Dim objDataSemDia As Date = CDate(strDiaDefault & "/" & strMesDefault & "/" & objDataInicial.Year.ToString)
 
                                                         'Adiciona mais um mês
                                                         objDataSemDia = objDataSemDia.AddMonths(1)
 
                                                         'Verifica se a data de inicio é maior que a data atual com o dia 01 do mês + 1
-                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/" & Now.Year.ToString)) <= objDataSemDia Then
+                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/yyyy")) <= objDataSemDia Then
 
                                                             'Verifica se a data de início é menor ou igual a reversão de ano
                                                             If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= objDataSemDia Then
