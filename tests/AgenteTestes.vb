@@ -237,6 +237,8 @@ Public Class AgenteTestes
         Assert.Equal({Now.ToString("dd/MM/yyyy"), "06:00:00"}, {objAgenda.Data, objAgenda.Hora})
         objAgenda = Agenda(Mensal(Now.Date.AddDays(1).AddHours(6), {1}, {1}))
         Assert.Equal("01/01/" & (Now.Year + 1), objAgenda.Data)
+        objAgenda = Agenda(Mensal(Now.Date.AddHours(6), {2}, {31}))
+        Assert.Equal("01/03/" & If(Now.Month <= 2, Now.Year, Now.Year + 1), objAgenda.Data)
     End Sub
 
     <Fact>

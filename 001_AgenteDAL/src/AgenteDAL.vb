@@ -595,6 +595,7 @@ Public Class AgenteDAL
 
                                                                 'Carrega o dia menor
                                                                 intMenorDia = objDataInicial.Day
+                                                                intMenorMes = objDataInicial.Month
 
                                                                 Exit For
 
