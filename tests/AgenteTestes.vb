@@ -204,6 +204,17 @@ Public Class AgenteTestes
         Return objAtualizacao
     End Function
 
+    ''' <summary>
+    ''' The first of the hours 00:00, 00:00 + pintHoras… of today that has not passed.
+    ''' </summary>
+    Private Function ProximaHora(pintHoras As Integer) As String
+        Dim objHora As Date = Now.Date
+        While objHora < Now
+            objHora = objHora.AddHours(pintHoras)
+        End While
+        Return objHora.ToString("HH:mm:ss")
+    End Function
+
     <Fact>
     Public Sub AgendaUmaVez()
         Dim objAgenda As ConfiguracoesAtualizacaoInfo = Agenda(New AtualizacaoInfo With {.trf_repetir = 0, .trf_datainicio = Now.Date.AddDays(3).AddHours(9.5)})
@@ -239,6 +250,12 @@ Public Class AgenteTestes
         Assert.Equal("01/01/" & (Now.Year + 1), objAgenda.Data)
         objAgenda = Agenda(Mensal(Now.Date.AddHours(6), {2}, {31}))
         Assert.Equal("01/03/" & If(Now.Month <= 2, Now.Year, Now.Year + 1), objAgenda.Data)
+    End Sub
+
+    <Fact>
+    Public Sub AgendaHoraEmHora()
+        Assert.Equal(ProximaHora(5), Agenda(Semanal(Now.Date.AddDays(-10).AddHours(7), Now.DayOfWeek, 5)).Hora)
+        Assert.Equal(ProximaHora(5), Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), {Now.Month}, {Now.Day}, 5)).Hora)
     End Sub
 
     <Fact>

@@ -650,7 +650,7 @@ Public Class AgenteDAL
                                                 End If
 
                                                 'Se a hora for maior que a hora atual para iniciar e o dia que deverá buscar as informações também deve ser maior ou igual à hora atual, então, seta o horário
-                                                If Convert.ToDateTime(arrInfoHoras(cont)) >= Convert.ToDateTime(objDataInicial) Then
+                                                If Convert.ToDateTime(arrInfoHoras(cont)) >= Convert.ToDateTime(Now) Then
 
                                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(arrInfoHoras(cont), objMascaraDefault).ToString("HH:mm:ss")
 
