@@ -7,8 +7,8 @@ AQUI="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 NGINX="$(command -v nginx || echo /usr/sbin/nginx)"
 PID=/tmp/agente-nginx/nginx.pid
 mkdir -p /tmp/agente-nginx
-if [ -s "$PID" ] && kill -0 "$(cat "$PID")" 2>/dev/null; then
-    ANTIGO="$(cat "$PID")"
+ANTIGO="$(cat "$PID" 2>/dev/null || true)"
+if [ -n "$ANTIGO" ] && grep -qs nginx "/proc/$ANTIGO/cmdline"; then
     kill -QUIT "$ANTIGO"
     while kill -0 "$ANTIGO" 2>/dev/null; do sleep 0.1; done
 fi
