@@ -29,6 +29,7 @@ Public Class AgenteTestes
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.CurrentDirectory = strDiretorio
         SistemaAgenteInfo.GeraLog = False
+        SistemaAgenteInfo.CnpjEscritorio = String.Empty
         Directory.Delete(strRaiz, True)
     End Sub
 
@@ -127,14 +128,12 @@ Public Class AgenteTestes
         Assert.Equal({Now.ToString("dd/MM/yyyy"), "22:30:00"}, {objDados.Tables("Acoes").Rows(1)("data"), objDados.Tables("Acoes").Rows(1)("hora")})
         Assert.Equal({"Lalur", "Fluxo"}, objDados.Tables("Acoes").Rows(3).GetChildRows("Detalhes").Select(Function(o) o("detalhe")))
         Assert.Equal({"ID", "Servidor", "Ação", "Usuário"}, arrViews.Select(Function(o, i) o.Columns(If(i < 2, i, i + 2)).Caption))
-        SistemaAgenteInfo.CnpjEscritorio = String.Empty
     End Sub
 
     <Fact>
     Public Sub InicioDeEscritorioDesconhecido()
         SistemaAgenteInfo.CnpjEscritorio = "99999999000199"
         Assert.Null(objAgente.BuscaConfiguracoes(Nothing))
-        SistemaAgenteInfo.CnpjEscritorio = String.Empty
     End Sub
 
     <Fact>
