@@ -27,7 +27,7 @@ Public Class AgenteDAL
     REM ########################################################################################################################################################################
 
     'URL de comunicação com a API
-    Private strUrlApiBase As String = "https://www.bririlix.com.br/webapi"
+    Private strUrlApiBase As String = ConfigurationManager.AppSettings("UrlApiBase")
 
     Private objComum As New ComumDAL
 
@@ -351,7 +351,7 @@ Public Class AgenteDAL
                                 'Verifica se já passou da data de início
                                 If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Now.ToString("dd/MM/yyyy") Then
 
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.Day.ToString & "/0" & Now.Month.ToString & "/" & Now.Year.ToString
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.ToString("dd/MM/yyyy")
                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
 
                                 Else
@@ -405,6 +405,9 @@ Public Class AgenteDAL
 
                                     End If
 
+                                    'Se a hora foi setada, o agendamento é hoje
+                                    If Not String.IsNullOrEmpty(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora) Then .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.ToString("dd/MM/yyyy")
+
                                 Else
 
                                     'Pega a menor data a repetir, a partir da data de início
@@ -441,7 +444,7 @@ Public Class AgenteDAL
                                 Dim intMaximoDeVezes As Int16 = 24
 
                                 'Se tiver repetição por hora, percorre até encontrar uma hora maior ou igual à hora setada no objeto
-                                If pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora > 0 Then
+                                If pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora > 0 And Not String.IsNullOrEmpty(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data) Then
 
                                     Dim arrInfoHoras() As DateTime
 
@@ -472,7 +475,6 @@ Public Class AgenteDAL
                             ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetir = 3 Then
 
                                 'Pega o dia menor 
-                                If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) >= Convert.ToDateTime(Now.Date.ToString("dd/MM/yyyy").ToString) Then
 
                                     'Verifica se a data de início é maior ou igual ao dia atual
 
@@ -537,7 +539,7 @@ Public Class AgenteDAL
                                         'Carrega o total de dias do mês
                                         Dim intDiasMes As Integer = 0
 
-                                        If intMenorMes > 0 Then intDiasMes = DateTime.DaysInMonth(Now.Year, intMenorMes)
+                                        If intMenorMes > 0 Then intDiasMes = DateTime.DaysInMonth(objDataInicial.Year, intMenorMes)
 
                                         'Carrega o primeiro menor dia, a partir do dia do mês do mês do sistema
                                         intMenorDia = 0
@@ -548,7 +550,7 @@ Public Class AgenteDAL
                                             For a1 As Integer = 0 To pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_diasmes.Count - 1
 
                                                 'Caso seja uma data do mês corrente igual ou superior ao mês atual do sistema
-                                                If Convert.ToDateTime(objDataInicial.ToString("dd/MM/" & Now.Year.ToString)) >= Convert.ToDateTime(Now.Date.ToString("dd/MM/" & Now.Year.ToString)) Then
+                                                If Convert.ToDateTime(objDataInicial.ToString("dd/MM/yyyy")) >= Convert.ToDateTime(Now.Date.ToString("dd/MM/" & Now.Year.ToString)) Then
 
                                                     Dim strInfoDiasMes As String = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_diasmes.Item(a1).ToString
 
@@ -557,12 +559,12 @@ Public Class AgenteDAL
                                                     'Verifica se o dia informado não é maior que o total de dias do mês e o dia informado não é maior que o dia da data inicial, se for, então não foi encontrado ainda o dia do mês que deverá inicializar
                                                     If CDbl(strInfoDiasMes) <= intDiasMes Then
 
-                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/" & Now.Year.ToString)) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/" & Now.Year.ToString)) Then
+                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/yyyy")) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/yyyy")) Then
 
-                                                            If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/" & Now.Year.ToString)) Then
+                                                            If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/yyyy")) Then
 
                                                                 'Carrega a variável definitiva dia, mes e ano
-                                                                objDataInicial = Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/" & Now.Year.ToString))
+                                                                objDataInicial = Convert.ToDateTime(strInfoDiasMes & "/" & objDataInicial.ToString("MM/yyyy"))
 
                                                                 'Carrega o dia menor
                                                                 intMenorDia = objDataInicial.Day
@@ -577,13 +579,13 @@ Public Class AgenteDAL
 
                                                         Dim strDiaDefault As String = "01"
                                                         Dim strMesDefault As String = objDataInicial.ToString("MM")
-                                                        Dim objDataSemDia As Date = CDate(strDiaDefault & "/" & strMesDefault & "/" & Now.Year.ToString)
+                                                        Dim objDataSemDia As Date = CDate(strDiaDefault & "/" & strMesDefault & "/" & objDataInicial.Year.ToString)
 
                                                         'Adiciona mais um mês
                                                         objDataSemDia = objDataSemDia.AddMonths(1)
 
                                                         'Verifica se a data de inicio é maior que a data atual com o dia 01 do mês + 1
-                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/" & Now.Year.ToString)) <= objDataSemDia Then
+                                                        If Convert.ToDateTime(objDataInicial.ToString("dd/MM/yyyy")) <= objDataSemDia Then
 
                                                             'Verifica se a data de início é menor ou igual a reversão de ano
                                                             If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= objDataSemDia Then
@@ -593,6 +595,7 @@ Public Class AgenteDAL
 
                                                                 'Carrega o dia menor
                                                                 intMenorDia = objDataInicial.Day
+                                                                intMenorMes = objDataInicial.Month
 
                                                                 Exit For
 
@@ -647,7 +650,7 @@ Public Class AgenteDAL
                                                 End If
 
                                                 'Se a hora for maior que a hora atual para iniciar e o dia que deverá buscar as informações também deve ser maior ou igual à hora atual, então, seta o horário
-                                                If Convert.ToDateTime(arrInfoHoras(cont)) >= Convert.ToDateTime(objDataInicial) Then
+                                                If Convert.ToDateTime(arrInfoHoras(cont)) >= Convert.ToDateTime(Now) Then
 
                                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(arrInfoHoras(cont), objMascaraDefault).ToString("HH:mm:ss")
 
@@ -660,8 +663,6 @@ Public Class AgenteDAL
                                         End If
 
                                     End If
-
-                                End If
 
                             End If
 
@@ -1208,7 +1209,7 @@ Public Class AgenteDAL
                     For intSistemas As Integer = 0 To pConexao.InfoAtualizacao.ListInfoSistema.Count - 1
 
                         Dim strNomeArquivo As String = String.Empty
-                        Dim strUrlDownload As String = "https://downloads.bririlix.com.br/downloads/"
+                        Dim strUrlDownload As String = ConfigurationManager.AppSettings("UrlDownloads")
                         Dim lstInfo As List(Of String) = New List(Of String)
 
                         Dim objRequest As HttpWebRequest = WebRequest.Create(strUrlDownload)
@@ -1233,7 +1234,7 @@ Public Class AgenteDAL
 
                         Dim lstInfoWeb As List(Of String) = New List(Of String)
 
-                        strUrlDownload = "https://downloads.bririlix.com.br/downloads/buddyweb/"
+                        strUrlDownload = ConfigurationManager.AppSettings("UrlDownloadsBuddyWeb")
 
                         objRequest = WebRequest.Create(strUrlDownload)
                         objRequest.Method = "GET"
@@ -1255,7 +1256,7 @@ Public Class AgenteDAL
 
                         If lstInfo.Count > 0 Then
 
-                            Dim dteDataUltima As DateTime
+                            Dim dteDataUltima As DateTime = DateTime.MinValue
 
                             For a As Integer = 0 To lstInfo.Count - 1
 
@@ -1271,7 +1272,7 @@ Public Class AgenteDAL
                                         If dteDataUltima <= dteDataHora And dteDataHora < DateTime.Now Then
                                             dteDataUltima = dteDataHora
                                             strNomeArquivo = RetornaNomeArquivo(Convert.ToString(lstInfo(a)))
-                                            strUrlDownload = "https://downloads.bririlix.com.br/downloads/"
+                                            strUrlDownload = ConfigurationManager.AppSettings("UrlDownloads")
                                         End If
 
                                     End If
@@ -1284,7 +1285,7 @@ Public Class AgenteDAL
 
                         If lstInfoWeb.Count > 0 Then
 
-                            Dim dteDataUltima As DateTime
+                            Dim dteDataUltima As DateTime = DateTime.MinValue
 
                             For a As Integer = 0 To lstInfoWeb.Count - 1
 
@@ -1303,7 +1304,7 @@ Public Class AgenteDAL
 
                                             strNomeArquivo = RetornaNomeArquivo(Convert.ToString(lstInfoWeb(a)))
 
-                                            strUrlDownload = "https://downloads.bririlix.com.br/downloads/buddyweb/"
+                                            strUrlDownload = ConfigurationManager.AppSettings("UrlDownloadsBuddyWeb")
 
                                         End If
 
@@ -1421,7 +1422,7 @@ Public Class AgenteDAL
             objProcessInfo.FileName = strExecutavel
             objProcessInfo.Arguments = strParametros
             objProcessInfo.WindowStyle = ProcessWindowStyle.Hidden
-            objProcessInfo.WorkingDirectory = strDiretorioExtracao
+            objProcessInfo.WorkingDirectory = Path.GetFullPath(strDiretorioExtracao)
 
             objProcess.StartInfo = objProcessInfo
             objProcess.Start()
@@ -1581,6 +1582,9 @@ Public Class AgenteDAL
 
                 For Each itprocess As Process In arProcess
 
+                    'Um processo que termina enquanto a lista é lida não tem mais nome a ler, então é pulado
+                    Try
+
                     'Verifica se o aplicativo é o que importa
                     If Not String.IsNullOrEmpty(arrArquivo(0)) Then
                         If Convert.ToString(itprocess.ProcessName).ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(0)) >= 0 Then
@@ -1605,6 +1609,9 @@ Public Class AgenteDAL
                             itprocess.Kill()
                         End If
                     End If
+
+                    Catch ex As InvalidOperationException
+                    End Try
 
                 Next
 
@@ -1649,7 +1656,7 @@ Public Class AgenteDAL
             End If
 
             'Executa o ixsatro-update
-            If File.Exists(strExecutavel) Then
+            If File.Exists(RTrim(strExecutavel)) Then
 
                 If File.Exists(pConexao.InfoAtualizacao.PastaInstalacao & "\config_agente.txt") Then File.Delete(pConexao.InfoAtualizacao.PastaInstalacao & "\config_agente.txt")
 
@@ -1720,7 +1727,7 @@ Public Class AgenteDAL
                 strParametros = CStr(strParametros & "|geralog=true|agentelog=true")
             End If
 
-            If File.Exists(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe ") Then
+            If File.Exists(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe") Then
                 Shell(CStr(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe " & strParametros), AppWinStyle.MinimizedFocus, False)
             End If
 
@@ -1808,7 +1815,7 @@ Public Class AgenteDAL
                 strParametros = CStr(strParametros & "|geralog=true|agentelog=true")
             End If
 
-            If File.Exists(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe ") Then
+            If File.Exists(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe") Then
                 Shell(CStr(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe " & strParametros), AppWinStyle.MinimizedFocus, False)
             End If
 
