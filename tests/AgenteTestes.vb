@@ -5,8 +5,6 @@ Imports Agente.DAL
 Imports Agente.Modelo
 Imports AtualizacaoInfo = Agente.Modelo.Atualizacao
 Imports Comum.Modelo
-Imports DevExpress.XtraGrid
-Imports DevExpress.XtraGrid.Views.Grid
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
@@ -102,39 +100,6 @@ Public Class AgenteTestes
         objConexao.InfoAtualizacao = New ConfiguracoesAtualizacaoInfo With {.PastaInstalacao = strInstalacao, .ListInfoSistema = pSistemas.Select(Function(s) New ConfiguracoesAtualizacaoSistemaInfo With {.Sistema = s}).ToList}
         Return objConexao
     End Function
-
-    ''' <summary>
-    ''' The grid's model of the settings: each connection with its update and the systems as details.
-    ''' </summary>
-    Private Function Grade(pConfiguracoes As ConfiguracoesInfo) As GridAgenteInfo
-        Return New GridAgenteInfo With {.ID = pConfiguracoes.ID, .Cnpj = objAgente.ToMask(EnuMascaraGrid.Cnpj, pConfiguracoes.Cnpj), .RazaoSocial = pConfiguracoes.RazaoSocial, .TempoDeBusca = objAgente.ToMask(EnuMascaraGrid.TempoBusca, pConfiguracoes.TempoDeBusca),
-            .ListInfoConexao = pConfiguracoes.ListInfoConexao.Select(Function(c) New GridConexaoInfo With {.Servidor = c.Servidor, .Porta = c.Porta, .Usuario = c.Usuario, .Senha = c.Senha, .Base = c.BancoDeDados, .id_tarefa = c.id_tarefa, .tarefa = c.tarefa,
-                .ListInfoAcao = New List(Of GridAcaoInfo) From {New GridAcaoInfo With {.Acao = "Atualização", .Data = c.InfoAtualizacao.Data, .Hora = c.InfoAtualizacao.Hora,
-                    .ListInfoDetalhe = c.InfoAtualizacao.ListInfoSistema.Select(Function(o) New GridDetalheInfo With {.Detalhe = o.Sistema}).ToList}}}).ToList}
-    End Function
-
-    <Fact>
-    Public Sub Inicio()
-        Dim objInfo As AgentesInfo = objAgente.RetornaDadosAgente("11222333000181")
-        SistemaAgenteInfo.CnpjEscritorio = objInfo.emp_cnpj
-        Dim objConfiguracoes As ConfiguracoesInfo = objAgente.BuscaConfiguracoes(objInfo)
-        Dim arrViews() As GridView = {New GridView, New GridView, New GridView, New GridView}
-        Dim objGrid As New GridControl With {.MainView = arrViews(0)}
-        objGrid.LevelTree.Nodes.Add().Nodes.Add().Nodes.Add()
-        objAgente.MontaGrid(objGrid, arrViews(0), arrViews(1), arrViews(2), arrViews(3), Grade(objConfiguracoes))
-        Dim objDados As DataSet = CType(objGrid.DataSource, DataTable).DataSet
-        Assert.Equal({"1", "11.222.333/0001-81", "Escritório Exemplo Ltda", "2 minuto(s)"}, objDados.Tables("Agente").Rows(0).ItemArray)
-        Assert.Equal({"1", "2", "3", "4"}, objDados.Tables("Acoes").Rows.Cast(Of DataRow).Select(Function(o) o("id_tarefa")))
-        Assert.Equal({Now.ToString("dd/MM/yyyy"), "22:30:00"}, {objDados.Tables("Acoes").Rows(1)("data"), objDados.Tables("Acoes").Rows(1)("hora")})
-        Assert.Equal({"Lalur", "Fluxo"}, objDados.Tables("Acoes").Rows(3).GetChildRows("Detalhes").Select(Function(o) o("detalhe")))
-        Assert.Equal({"ID", "Servidor", "Ação", "Usuário"}, arrViews.Select(Function(o, i) o.Columns(If(i < 2, i, i + 2)).Caption))
-    End Sub
-
-    <Fact>
-    Public Sub InicioDeEscritorioDesconhecido()
-        SistemaAgenteInfo.CnpjEscritorio = "99999999000199"
-        Assert.Null(objAgente.BuscaConfiguracoes(Nothing))
-    End Sub
 
     <Fact>
     Public Sub Atualizacao()

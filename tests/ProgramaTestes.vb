@@ -46,4 +46,41 @@ Public Class ProgramaTestes
         Assert.NotNull(objLogotipo)
     End Sub
 
+    ''' <summary>
+    ''' The grids the main window shows, main level first.
+    ''' </summary>
+    Private Shared Function Grades(pForm As Form) As DataGridView()
+        Return Controle(Of Control)(pForm, "AgenteGridControl").Controls.Cast(Of DataGridView).Reverse.ToArray
+    End Function
+
+    <Fact>
+    Public Sub InicioCarregaAsTarefasDoEscritorioInformado()
+        Try
+            Using objForm As New AgenteXtraForm
+                objForm.Show()
+                Controle(Of TextBox)(objForm, "CnpjTextBox").Text = "11222333000181"
+                Controle(Of Button)(objForm, "CarregarButton").PerformClick()
+                Dim arrGrades() As DataGridView = Grades(objForm)
+                Assert.Equal({"ID", "Servidor", "Ação", "Usuário"}, arrGrades.Select(Function(o, i) o.Columns(If(i < 2, i, i + 2)).HeaderText))
+                Assert.Equal({"1", "11.222.333/0001-81", "Escritório Exemplo Ltda", "2 minuto(s)"}, arrGrades(0).Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(o) o.Value))
+                Assert.Equal({4, 1, 1}, arrGrades.Skip(1).Select(Function(o) o.RowCount))
+                Assert.Equal("Lalur", arrGrades(3).Rows(0).Cells(6).Value)
+                Assert.Equal("Escritório Exemplo Ltda", SistemaAgenteInfo.NomeEscritorio)
+            End Using
+            ' Started again with an argument (the test host has some), it loads the CNPJ saved above.
+            Using objForm As New AgenteXtraForm
+                objForm.Show()
+                Assert.Equal("11222333000181", Controle(Of TextBox)(objForm, "CnpjTextBox").Text)
+                Assert.Equal(4, Grades(objForm).Length)
+                Controle(Of TextBox)(objForm, "CnpjTextBox").Text = "99999999000199"
+                Controle(Of Button)(objForm, "CarregarButton").PerformClick()
+                Assert.Empty(Grades(objForm))
+                Assert.Equal("Nenhuma tarefa encontrada.", Controle(Of Control)(objForm, "SituacaoLabelControl").Text)
+            End Using
+        Finally
+            DeleteSetting("BuddywebAgente")
+            SistemaAgenteInfo.CnpjEscritorio = String.Empty
+        End Try
+    End Sub
+
 End Class

@@ -10,7 +10,7 @@ Namespace XtraGrid
         Private ReadOnly objLigacao As New BindingSource
 
         Public Sub New()
-            LevelTree = New GridLevelNode(Me, Nothing)
+            LevelTree = New GridLevelNode(Me, Nothing) With {.Ligacao = objLigacao}
         End Sub
 
         Public Property MainView As Views.Grid.GridView
@@ -49,12 +49,6 @@ Namespace XtraGrid
             Controls.Add(pView.Tabela)
             pView.Tabela.BringToFront()
         End Sub
-
-        Friend ReadOnly Property Ligacao As BindingSource
-            Get
-                Return objLigacao
-            End Get
-        End Property
     End Class
 
     Public Class GridLevelNode
