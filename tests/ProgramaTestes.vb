@@ -29,23 +29,6 @@ Public Class ProgramaTestes
         End Try
     End Sub
 
-    <Fact>
-    Public Sub SobreMostraOEscritorioEAArte()
-        SistemaAgenteInfo.NomeEscritorio = "Escritório Modelo"
-        SistemaAgenteInfo.IDEscritorio = 7
-        Dim strCliente As String = Nothing
-        Dim objLogotipo As Image = Nothing
-        Using objForm As New AgenteXtraForm
-            objForm.Show()
-            AbreModal(objForm, "SobreButton", Sub(f)
-                                                  strCliente = Controle(Of Label)(f, "ClienteLabel").Text & "|" & Controle(Of Label)(f, "IDLabel").Text
-                                                  objLogotipo = Controle(Of PictureBox)(f, "logotipoPictureBox").Image
-                                              End Sub)
-        End Using
-        Assert.Equal("Escritório Modelo|7", strCliente)
-        Assert.NotNull(objLogotipo)
-    End Sub
-
     ''' <summary>
     ''' The grids the main window shows, main level first.
     ''' </summary>
@@ -54,7 +37,7 @@ Public Class ProgramaTestes
     End Function
 
     <Fact>
-    Public Sub InicioCarregaAsTarefasDoEscritorioInformado()
+    Public Sub InicioCarregaAsTarefasDoEscritorioESobreMostraO()
         Try
             Using objForm As New AgenteXtraForm
                 objForm.Show()
@@ -65,7 +48,18 @@ Public Class ProgramaTestes
                 Assert.Equal({"1", "11.222.333/0001-81", "Escritório Exemplo Ltda", "2 minuto(s)"}, arrGrades(0).Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(o) o.Value))
                 Assert.Equal({4, 1, 1}, arrGrades.Skip(1).Select(Function(o) o.RowCount))
                 Assert.Equal("Lalur", arrGrades(3).Rows(0).Cells(6).Value)
-                Assert.Equal("Escritório Exemplo Ltda", SistemaAgenteInfo.NomeEscritorio)
+                ' Choosing a connection shows its own action: the daily one is due today.
+                arrGrades(1).CurrentCell = arrGrades(1).Rows(1).Cells(1)
+                Assert.Equal({Now.ToString("dd/MM/yyyy"), "Fluxo"}, {arrGrades(2).Rows(0).Cells(5).Value, arrGrades(3).Rows(0).Cells(6).Value})
+                ' The About window shows the office loaded.
+                Dim strCliente As String = Nothing
+                Dim objLogotipo As Image = Nothing
+                AbreModal(objForm, "SobreButton", Sub(f)
+                                                      strCliente = Controle(Of Label)(f, "ClienteLabel").Text & "|" & Controle(Of Label)(f, "IDLabel").Text
+                                                      objLogotipo = Controle(Of PictureBox)(f, "logotipoPictureBox").Image
+                                                  End Sub)
+                Assert.Equal("Escritório Exemplo Ltda|1", strCliente)
+                Assert.NotNull(objLogotipo)
             End Using
             ' Started again with an argument (the test host has some), it loads the CNPJ saved above.
             Using objForm As New AgenteXtraForm

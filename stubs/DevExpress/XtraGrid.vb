@@ -7,10 +7,8 @@ Namespace XtraGrid
     Public Class GridControl
         Inherits Panel
 
-        Private ReadOnly objLigacao As New BindingSource
-
         Public Sub New()
-            LevelTree = New GridLevelNode(Me, Nothing) With {.Ligacao = objLigacao}
+            LevelTree = New GridLevelNode(Me, Nothing)
         End Sub
 
         Public Property MainView As Views.Grid.GridView
@@ -18,33 +16,34 @@ Namespace XtraGrid
         Public ReadOnly Property LevelTree As GridLevelNode
 
         Public Property DataSource As Object
-            Get
-                Return objLigacao.DataSource
-            End Get
-            Set(value As Object)
-                objLigacao.DataMember = String.Empty
-                objLigacao.DataSource = value
-            End Set
-        End Property
 
         ''' <summary>
         ''' Shows the main view bound to the data source.
         ''' </summary>
         Public Sub ForceInitialize()
             Controls.Clear()
-            If MainView IsNot Nothing Then Mostra(MainView, objLigacao)
+            If MainView Is Nothing Then Return
+            MainView.Detalhe = Nothing
+            MainView.Tabela.DataSource = DataSource
+            Mostra(MainView)
         End Sub
 
+        ''' <summary>
+        ''' Shows a level under the view above it, with the rows that its relation gives for the row
+        ''' chosen there.
+        ''' </summary>
         Friend Sub MostraNivel(pNivel As GridLevelNode)
-            Dim objPai As BindingSource = pNivel.Pai.Ligacao
-            Dim objLista As DataView = TryCast(objPai?.List, DataView)
-            If objLista Is Nothing OrElse Not objLista.Table.ChildRelations.Contains(pNivel.RelationName) Then Return
-            pNivel.Ligacao = New BindingSource(objPai, pNivel.RelationName)
-            Mostra(pNivel.LevelTemplate, pNivel.Ligacao)
+            Dim objPai As Views.Grid.GridView = If(pNivel.Pai.Pai Is Nothing, MainView, pNivel.Pai.LevelTemplate)
+            Dim objDados As DataSet = TryCast(DataSource, DataTable)?.DataSet
+            If objPai Is Nothing OrElse Not Controls.Contains(objPai.Tabela) OrElse objDados Is Nothing OrElse Not objDados.Relations.Contains(pNivel.RelationName) Then Return
+            objPai.Relacao = pNivel.RelationName
+            objPai.Detalhe = pNivel.LevelTemplate
+            pNivel.LevelTemplate.Detalhe = Nothing
+            Mostra(pNivel.LevelTemplate)
+            objPai.AtualizaDetalhe()
         End Sub
 
-        Private Sub Mostra(pView As Views.Grid.GridView, pLigacao As BindingSource)
-            pView.Tabela.DataSource = pLigacao
+        Private Sub Mostra(pView As Views.Grid.GridView)
             pView.Tabela.Dock = DockStyle.Top
             Controls.Add(pView.Tabela)
             pView.Tabela.BringToFront()
@@ -61,7 +60,6 @@ Namespace XtraGrid
         End Sub
 
         Friend ReadOnly Property Pai As GridLevelNode
-        Friend Property Ligacao As BindingSource
 
         Public Property RelationName As String = String.Empty
 
@@ -197,6 +195,26 @@ Namespace XtraGrid.Views.Grid
 
     Public Class GridView
         Friend ReadOnly Tabela As New DataGridView With {.AutoGenerateColumns = False, .ReadOnly = True, .AllowUserToAddRows = False, .Height = 120}
+
+        ''' <summary>
+        ''' The view of the level below, and the relation that gives its rows.
+        ''' </summary>
+        Friend Detalhe As GridView
+        Friend Relacao As String
+
+        Public Sub New()
+            AddHandler Tabela.CurrentCellChanged, Sub() AtualizaDetalhe()
+        End Sub
+
+        ''' <summary>
+        ''' Shows in the level below the rows related to the chosen row.
+        ''' </summary>
+        Friend Sub AtualizaDetalhe()
+            If Detalhe Is Nothing Then Return
+            Detalhe.Tabela.DataSource = TryCast(Tabela.CurrentRow?.DataBoundItem, DataRowView)?.CreateChildView(Relacao)
+            Detalhe.AtualizaDetalhe()
+        End Sub
+
 
         Public Property ViewCaption As String = String.Empty
         Public Property ScrollStyle As ScrollStyleFlags
