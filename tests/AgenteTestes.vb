@@ -206,10 +206,10 @@ Public Class AgenteTestes
     End Function
 
     ''' <summary>
-    ''' The first of the hours 00:00, 00:00 + pintHoras… of today that has not passed.
+    ''' The first of the hours pInicio, pInicio + pintHoras… from today that has not passed.
     ''' </summary>
-    Private Function ProximaHora(pintHoras As Integer) As String
-        Dim objHora As Date = Now.Date
+    Private Function ProximaHora(pInicio As Date, pintHoras As Integer) As String
+        Dim objHora As Date = Now.Date.Add(pInicio.TimeOfDay)
         While objHora < Now
             objHora = objHora.AddHours(pintHoras)
         End While
@@ -251,12 +251,18 @@ Public Class AgenteTestes
         Assert.Equal("01/01/" & (Now.Year + 1), objAgenda.Data)
         objAgenda = Agenda(Mensal(Now.Date.AddHours(6), {2}, {31}))
         Assert.Equal("01/03/" & If(Now.Month <= 2, Now.Year, Now.Year + 1), objAgenda.Data)
+        ' With no month or no day chosen there is no date.
+        Assert.Equal("", Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), {}, {1})).Data)
+        Assert.Equal("", Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), arrMeses, {})).Data)
     End Sub
 
     <Fact>
     Public Sub AgendaHoraEmHora()
-        Assert.Equal(ProximaHora(5), Agenda(Semanal(Now.Date.AddDays(-10).AddHours(7), Now.DayOfWeek, 5)).Hora)
-        Assert.Equal(ProximaHora(5), Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), {Now.Month}, {Now.Day}, 5)).Hora)
+        Assert.Equal(ProximaHora(Now.Date.AddHours(7), 5), Agenda(Semanal(Now.Date.AddDays(-10).AddHours(7), Now.DayOfWeek, 5)).Hora)
+        Assert.Equal(ProximaHora(Now.Date.AddHours(6), 5), Agenda(Mensal(Now.Date.AddMonths(-2).AddHours(6), {Now.Month}, {Now.Day}, 5)).Hora)
+        ' On a later day the first hour is the one set.
+        Assert.Equal("07:00:00", Agenda(Semanal(Now.Date.AddDays(2).AddHours(7), Now.AddDays(5).DayOfWeek, 5)).Hora)
+        Assert.Equal("06:00:00", Agenda(Mensal(Now.Date.AddDays(1).AddHours(6), {1}, {1}, 5)).Hora)
     End Sub
 
     <Fact>

@@ -453,7 +453,7 @@ Public Class AgenteDAL
                                         ReDim Preserve arrInfoHoras(cont)
 
                                         If cont = 0 Then
-                                            arrInfoHoras(cont) = Convert.ToDateTime(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data)
+                                            arrInfoHoras(cont) = Convert.ToDateTime(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data).Add(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.TimeOfDay)
                                         Else
                                             arrInfoHoras(cont) = Convert.ToDateTime(Convert.ToDateTime(arrInfoHoras(cont - 1))).AddHours(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora)
                                         End If
@@ -489,8 +489,8 @@ Public Class AgenteDAL
                                     Dim intMenorMes As Int16
                                     Dim intMenorDia As Int16
 
-                                    'Percorre as datas para identificar o menor mês
-                                    While True
+                                    'Percorre as datas para identificar o menor mês, até um ano após hoje ou após a data de início
+                                    While objDataInicial <= Now.Date.AddYears(1) Or objDataInicial <= pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.AddYears(1)
 
                                         'BUSCA O MESES SELECIONADOS
                                         intMenorMes = 0
@@ -644,7 +644,7 @@ Public Class AgenteDAL
                                                 ReDim Preserve arrInfoHoras(cont)
 
                                                 If cont = 0 Then
-                                                    arrInfoHoras(cont) = Convert.ToDateTime(objDataInicial).AddHours(0)
+                                                    arrInfoHoras(cont) = Convert.ToDateTime(objDataInicial).Add(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.TimeOfDay)
                                                 Else
                                                     arrInfoHoras(cont) = Convert.ToDateTime(Convert.ToDateTime(arrInfoHoras(cont - 1))).AddHours(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora)
                                                 End If
