@@ -108,15 +108,20 @@ Public Class AgenteTestes
             Instala(strAtualizador)
         Next
         Dim strWinRar As String = Instala("WinRAR/WinRAR.exe")
-        ' Other processes keep ending on the machine meanwhile.
+        ' Other processes keep ending on the machine meanwhile; the running Escrita is closed.
         Dim objOutros As Process = Process.Start("sh", "-c ""while :; do /bin/true; done""")
+        File.Copy("/bin/sleep", Path.Combine(strRaiz, "escritafiscal"))
+        Dim objEscrita As Process = Process.Start(Path.Combine(strRaiz, "escritafiscal"), "60")
         Try
-            Executa(strWinRar, "Atualizacao", Atualizar("Lalur", "Fluxo", "Escrita"))
+            ' The web product's package has no date in its name and is not taken.
+            Executa(strWinRar, "Atualizacao", Atualizar("Administrativo", "Lalur", "Fluxo", "Escrita"))
+            Assert.True(objEscrita.WaitForExit(5000))
         Finally
             objOutros.Kill()
+            If Not objEscrita.HasExited Then objEscrita.Kill()
         End Try
         Assert.Equal({"EscritaWinUpdate202604151200.Exe", "FluxoWinUpdate202603011200.Exe", "LalurWinUpdate202606101200.Exe"}, Directory.GetFiles(Path.Combine(strAgente, "Spool")).Select(AddressOf Path.GetFileName).OrderBy(Function(s) s))
-        Assert.StartsWith("X ", Registro("WinRAR/WinRAR.exe"))
+        Assert.StartsWith("X " & strAgente & "\Spool\LalurWinUpdate202606101200.Exe " & strInstalacao & "\ -o+ -inul" & vbLf, Registro("WinRAR/WinRAR.exe"))
         For Each strAtualizador As String In arrAtualizadores
             Assert.Equal("/silenciosa/geralog" & vbLf & "|server=localhost|porta=3306|usuario=agente|senha=segredo|bancodados=erp" & vbLf, Registro(strAtualizador))
         Next

@@ -1414,7 +1414,8 @@ Public Class AgenteDAL
 
             If Right(strDiretorioExtracao, 1) <> "\" Then strDiretorioExtracao = CStr(strDiretorioExtracao + "\")
 
-            Dim strParametros As String = " X" & Space(2) & strArquivo & Space(2) & strDiretorioExtracao & " -o+ -inul "
+            'Os caminhos vão entre aspas, pois podem ter espaços; a barra final da pasta é dobrada para não escapar a aspa
+            Dim strParametros As String = " X" & Space(2) & """" & strArquivo & """" & Space(2) & """" & strDiretorioExtracao & "\"" -o+ -inul "
             Dim objProcessInfo As New ProcessStartInfo
             Dim objProcess As New Process
 
@@ -1496,7 +1497,7 @@ Public Class AgenteDAL
 
     Private Function RetornaDataHora(ByVal pstrString As String) As DateTime
 
-        Dim strDataHora As String = String.Empty
+        Dim strDataHora As String = Convert.ToString(DateTime.MinValue)
 
         Dim pattern As String = "WinUpdate(\d{12})\.Exe"
         Dim objMatch As Match = Regex.Match(pstrString, pattern)
@@ -1560,7 +1561,7 @@ Public Class AgenteDAL
             ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "declarar" Then
                 arrArquivo(0) = pstrSistema.ToLower.Replace(" ", String.Empty)
                 arrArquivo(1) = "webservice.ui.windows"
-            ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "escritafiscal" Then
+            ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "escrita" Then
                 arrArquivo(0) = pstrSistema.ToLower.Replace(" ", String.Empty)
                 arrArquivo(1) = "webservice.ui.windows"
                 arrArquivo(2) = "importacao.ui.windows"
@@ -1568,7 +1569,7 @@ Public Class AgenteDAL
             ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "fluxo" Then
                 arrArquivo(0) = pstrSistema.ToLower.Replace(" ", String.Empty)
                 arrArquivo(1) = "webservice.ui.windows"
-            ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "folhapagamento" Then
+            ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "folha" Then
                 arrArquivo(0) = pstrSistema.ToLower.Replace(" ", String.Empty)
                 arrArquivo(1) = "webservice.ui.windows"
             ElseIf pstrSistema.ToLower.Replace(" ", String.Empty) = "lalur" Then
