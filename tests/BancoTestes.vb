@@ -65,6 +65,7 @@ Public Class BancoTestes
     <Theory>
     <InlineData("PRACA DA SE, 20", "PCA", "DA SE", "20", "")>
     <InlineData("RUA DAS FLORES, 123 - APTO 4", "R", "DAS FLORES", "123", "APTO 4")>
+    <InlineData("RUA DAS FLORES, 45,APTO 2", "R", "DAS FLORES", "45", "APTO 2")>
     <InlineData("AV BRASIL NRO 500 SALA 2", "AV", "BRASIL 500", "500", "SALA 2")>
     <InlineData("ROD BR 101 KM 30", "ROD", "BR 101", "KM 30", "")>
     <InlineData("RUA 7 DE SETEMBRO S/N", "R", "7 DE SETEMBRO", "S/N", "")>

@@ -99,7 +99,7 @@ Public Class ComumDAL
     ''' <summary>
     ''' Splits a free-form address into street type, street name, number and complement. The first
     ''' word is taken as the type, normalised by TrazTipoLogradouro and then replaced by its tabaux
-    ''' code. The rest is cut at the first marker found, tried in this order: comma, "NRO", "KM", "
+    ''' code. The rest is cut at the first marker found, tried in this order: comma, " NRO", " KM", "
     ''' N ", the two further number markers, " S/N", hyphen, and finally the first digit. Example:
     ''' "RUA A 100" gives the code for "Rua", street "A" and number "100". pstrComplemento is not
     ''' cleared on entry, so callers pass it empty.
@@ -188,14 +188,14 @@ Public Class ComumDAL
 
                     blnTipoComplemento = True
 
-                ElseIf InStr(1, pstrLogradouro, "NRO") > 0 Then
+                ElseIf InStr(1, pstrLogradouro, " NRO") > 0 Then
 
                     ' For word markers the searched text includes the leading space, so the street
                     ' is cut just before the marker word.
                     intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, " NRO")
                     intEspacoComplemento = InStr(1, pstrEndereco, " NRO")
 
-                ElseIf InStr(1, pstrLogradouro, "KM") > 0 Then
+                ElseIf InStr(1, pstrLogradouro, " KM") > 0 Then
 
                     intPosicaoPrimeiroEspaco = InStr(1, pstrLogradouro, " KM")
                     intEspacoComplemento = InStr(1, pstrEndereco, " KM")
@@ -314,7 +314,7 @@ Public Class ComumDAL
 
                     If Not pstrNumero.Length = intEspacoComplemento1 Then
 
-                        pstrComplemento = pstrNumero.Substring(intEspacoComplemento1 + 1, pstrNumero.Length - intEspacoComplemento1 - 1).Trim()
+                        pstrComplemento = pstrNumero.Substring(intEspacoComplemento1).Trim()
                         pstrNumero = Microsoft.VisualBasic.Left(pstrNumero, intEspacoComplemento1 - 1).Trim()
 
                     Else
@@ -2529,9 +2529,8 @@ Public Class ComumDAL
     Public Sub CompactaArquivoZip(pstrArquivoZip As String, pstrArquivo As String, pblnAlerta As Boolean) Implements IComum.CompactaArquivoZip
         Try
             ' The source is opened before the archive is touched, so a missing source file fails
-            ' before any zip file is created. An error other than the duplicate below leaves this
-            ' stream open.
-            Dim fs As FileStream = New FileStream(pstrArquivo, FileMode.Open, FileAccess.Read)
+            ' before any zip file is created. It is closed on every way out, an error included.
+            Using fs As FileStream = New FileStream(pstrArquivo, FileMode.Open, FileAccess.Read)
             Dim fi As FileInfo = New FileInfo(pstrArquivo)
             Dim i As Int32 = 0
             Dim QuantLidos As Int64 = 0
@@ -2602,6 +2601,7 @@ Public Class ComumDAL
             End If
             fs.Close()
             fi = Nothing
+            End Using
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
@@ -2763,7 +2763,9 @@ Public Class ComumDAL
                         Directory.CreateDirectory(Path.GetDirectoryName(caminhoCompleto))
 
                         Using fileStream As FileStream = File.Create(caminhoCompleto)
-                            entry.Open().CopyTo(fileStream)
+                            Using objEntrada As Stream = entry.Open()
+                                objEntrada.CopyTo(fileStream)
+                            End Using
                         End Using
                     End If
                 End If
