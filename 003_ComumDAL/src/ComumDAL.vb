@@ -2595,7 +2595,6 @@ Public Class ComumDAL
                 ' On a duplicate with pblnAlerta False, nothing is written and the method returns
                 ' normally.
                 If pblnAlerta Then
-                    fs.Close()
                     Throw New Exception("Já existe esse arquivo!")
                 End If
             End If
