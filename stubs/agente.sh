@@ -6,10 +6,10 @@
 set -e
 AQUI="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 bash "$AQUI/web/inicia.sh"
-dotnet build "$AQUI/../002_AgenteUIWindows/src/AgenteUIWindows.vbproj" -nologo -v q >/dev/null
+dotnet build "$AQUI/../Agente.UI.Windows/AgenteUIWindows.vbproj" -nologo -v q >/dev/null
 bash "$AQUI/programas/instala.sh" /tmp/IxsaTro
 mkdir -p /tmp/IxsaTro/Agente
-cp -r "$AQUI/../002_AgenteUIWindows/src/bin/Debug/net48/." /tmp/IxsaTro/Agente/
+cp -r "$AQUI/../Agente.UI.Windows/bin/Debug/net48/." /tmp/IxsaTro/Agente/
 sed -i 's#https://[^/"]*#http://127.0.0.1:8089#' /tmp/IxsaTro/Agente/Agente.UI.Windows.exe.config
 cd /tmp/IxsaTro/Agente
 LANG=pt_BR.UTF-8 MONO_IOMAP=all exec xvfb-run -a -s "-screen 0 1280x800x24" mono Agente.UI.Windows.exe "$@"
