@@ -51,7 +51,7 @@ Public Class PortalBLL
         End Try
     End Function
 
-    Public Sub BuscaNotasPortal(pstrCaminho As String, pdtaDataInicial? As Date, pdtaDataFinal? As Date, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String) Implements IPortal.BuscaNotasPortal
+    Public Sub BuscaNotasPortal(pstrCaminho As String, pdtaDataInicial? As Date, pdtaDataFinal? As Date, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String) Implements IPortal.BuscaNotasPortal
         Try
 
             ' A null or empty path throws before the data layer is called, so nothing is
@@ -62,7 +62,7 @@ Public Class PortalBLL
 
             End If
 
-            objPortal.BuscaNotasPortal(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrpstrCnpjEscritorio)
+            objPortal.BuscaNotasPortal(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrCnpjEscritorio)
 
         Catch ex As Exception
             ' Only the message is kept, so the path error above reaches the caller unchanged.
@@ -71,9 +71,9 @@ Public Class PortalBLL
         End Try
     End Sub
 
-    Public Function ValidaPortal(pstrpstrCnpjEscritorio As String, pstrCnpjEmpresa As String) As Boolean Implements IPortal.ValidaPortal
+    Public Function ValidaPortal(pstrCnpjEscritorio As String, pstrCnpjEmpresa As String) As Boolean Implements IPortal.ValidaPortal
         Try
-            Return objPortal.ValidaPortal(pstrpstrCnpjEscritorio, pstrCnpjEmpresa)
+            Return objPortal.ValidaPortal(pstrCnpjEscritorio, pstrCnpjEmpresa)
 
         Catch ex As Exception
             Throw New Exception(ex.Message)

@@ -107,23 +107,23 @@ Public Class PortalDAL
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Function
-    Public Sub BuscaNotasPortal(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String) Implements IPortal.BuscaNotasPortal
+    Public Sub BuscaNotasPortal(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String) Implements IPortal.BuscaNotasPortal
         Try
             If (SistemaImportacaoInfo.TipoImportacao = EnuTipoImportacao.SAT) Then
                 objComum.AtualizaSplashScreen("Buscando os arquivos de SAT/CF-e XML", String.Empty)
-                BuscaNotasPortalSAT(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrpstrCnpjEscritorio)
+                BuscaNotasPortalSAT(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrCnpjEscritorio)
             ElseIf (SistemaImportacaoInfo.TipoImportacao = EnuTipoImportacao.NFe) Then
                 objComum.AtualizaSplashScreen("Buscando os arquivos de NF-e/NFC-e XML", String.Empty)
-                BuscaNotasPortalNFE(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrpstrCnpjEscritorio)
+                BuscaNotasPortalNFE(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrCnpjEscritorio)
             ElseIf (SistemaImportacaoInfo.TipoImportacao = EnuTipoImportacao.NFSe) Then
                 objComum.AtualizaSplashScreen("Buscando os arquivos de NFS-e XML", String.Empty)
-                BuscaNotasPortalNFSe(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrpstrCnpjEscritorio)
+                BuscaNotasPortalNFSe(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrCnpjEscritorio)
             End If
         Catch ex As Exception
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Sub
-    Private Sub BuscaNotasPortalSAT(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+    Private Sub BuscaNotasPortalSAT(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String)
         Try
             Dim strSQL As String
             Dim objCmd As MySql.Data.MySqlClient.MySqlCommand
@@ -131,7 +131,7 @@ Public Class PortalDAL
 
             strSQL = "select c.chave_cfe, c.arquivo_xml from cfe c join perfil_cliente pc on pc.id_perfil_cliente = c.id_perfil_cliente " &
             "join perfil_escritorio pe on pe.id_perfil_escritorio = pc.id_perfil_escritorio where coalesce(pc.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEmpresa) &
-             " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrpstrCnpjEscritorio) & " and c.data_emissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
+             " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEscritorio) & " and c.data_emissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
              " and c.data_emissao <= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataFinal)
 
             objCmd = objDataBase.CriaComandoMySql(strSQL)
@@ -148,15 +148,15 @@ Public Class PortalDAL
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Sub
-    Private Sub BuscaNotasPortalNFE(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+    Private Sub BuscaNotasPortalNFE(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String)
         Try
-            BuscaNotasPortalNFEEntradas(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrpstrCnpjEscritorio)
-            BuscaNotasPortalNFESaidas(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrpstrCnpjEscritorio)
+            BuscaNotasPortalNFEEntradas(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrCnpjEscritorio)
+            BuscaNotasPortalNFESaidas(pstrCaminho, pdtaDataInicial, pdtaDataFinal, pstrCnpjEmpresa, pstrCnpjEscritorio)
         Catch ex As Exception
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Sub
-    Private Sub BuscaNotasPortalNFEEntradas(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+    Private Sub BuscaNotasPortalNFEEntradas(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String)
         Try
             Dim strSQL As String
             Dim objCmd As MySql.Data.MySqlClient.MySqlCommand
@@ -164,7 +164,7 @@ Public Class PortalDAL
 
             strSQL = "select m.chavenfe, m.xmldownload from manifestacaodestinatario m join perfil_cliente pc on pc.id_perfil_cliente = m.id_perfil_cliente " &
                 "join perfil_escritorio pe on pe.id_perfil_escritorio = pc.id_perfil_escritorio where coalesce(pc.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEmpresa) &
-                 " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrpstrCnpjEscritorio) & " and m.dataemissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
+                 " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEscritorio) & " and m.dataemissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
                  " and m.dataemissao <= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataFinal) & " and coalesce(m.statusdownloadretorno,'') = '138' and coalesce(m.xmldownload,'') <> '' "
 
             objCmd = objDataBase.CriaComandoMySql(strSQL)
@@ -194,7 +194,7 @@ Public Class PortalDAL
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Sub
-    Private Sub BuscaNotasPortalNFESaidas(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+    Private Sub BuscaNotasPortalNFESaidas(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String)
         Try
             Dim strSQL As String
             Dim objCmd As MySql.Data.MySqlClient.MySqlCommand
@@ -202,7 +202,7 @@ Public Class PortalDAL
 
             strSQL = "select x.chave_nfe, x.nfe_retorno_xml from xml_receita x join perfil_cliente pc " &
             "on pc.id_perfil_cliente = x.id_perfil_cliente join perfil_escritorio pe on pe.id_perfil_escritorio = pc.id_perfil_escritorio where coalesce(pc.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEmpresa) &
-             " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrpstrCnpjEscritorio) & " and x.data_emissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
+             " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEscritorio) & " and x.data_emissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
              " and x.data_emissao <= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataFinal) & " and coalesce(x.nfe_retorno_status,0) = 100 and coalesce(x.tipo,0) = 0 "
 
             objCmd = objDataBase.CriaComandoMySql(strSQL)
@@ -221,7 +221,7 @@ Public Class PortalDAL
             Throw New Exception(objComum.FormataErro(EnuTipoErro.Banco, Err, ex))
         End Try
     End Sub
-    Private Sub BuscaNotasPortalNFSe(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrpstrCnpjEscritorio As String)
+    Private Sub BuscaNotasPortalNFSe(pstrCaminho As String, pdtaDataInicial As Date?, pdtaDataFinal As Date?, pstrCnpjEmpresa As String, pstrCnpjEscritorio As String)
         Try
             Dim strSQL As String
             Dim objCmd As MySql.Data.MySqlClient.MySqlCommand
@@ -229,7 +229,7 @@ Public Class PortalDAL
 
             strSQL = "select n.codigoverificacao, n.arquivoxml from nfse n join perfil_cliente pc on pc.id_perfil_cliente = n.id_perfil_cliente " &
                 "join perfil_escritorio pe on pe.id_perfil_escritorio = pc.id_perfil_escritorio where coalesce(pc.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEmpresa) &
-                 " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrpstrCnpjEscritorio) & " and n.dataemissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
+                 " and coalesce(pe.cnpj,'') = " & objDataBase.ToSQL(EnuTipoSQL.Texto, pstrCnpjEscritorio) & " and n.dataemissao >= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataInicial) &
                  " and n.dataemissao <= " & objDataBase.ToSQL(EnuTipoSQL.Data, pdtaDataFinal)
 
             objCmd = objDataBase.CriaComandoMySql(strSQL)
@@ -251,17 +251,17 @@ Public Class PortalDAL
     ''' Checks run in this order: office CNPJ present, office has a portal profile, client has a
     ''' portal profile. The first failed check throws, so this never returns False.
     ''' </summary>
-    Public Function ValidaPortal(pstrpstrCnpjEscritorio As String, pstrCnpjEmpresa As String) As Boolean Implements IPortal.ValidaPortal
+    Public Function ValidaPortal(pstrCnpjEscritorio As String, pstrCnpjEmpresa As String) As Boolean Implements IPortal.ValidaPortal
         Try
-            Dim Val As Boolean = False
+            Dim blnRetorno As Boolean = False
 
-            If String.IsNullOrEmpty(pstrpstrCnpjEscritorio) Then
+            If String.IsNullOrEmpty(pstrCnpjEscritorio) Then
                 Throw New Exception("Favor informar nos Parâmetros da Escrita Fiscal o CNPJ do Escritório.")
             End If
 
             ' These checks call this class's own methods, so their errors bypass the FormataErro
             ' wrapping of PortalBLL's public check methods.
-            If (Me.VerificaSeEscritorioHabilitadoPortal(pstrpstrCnpjEscritorio) = False) Then
+            If (Me.VerificaSeEscritorioHabilitadoPortal(pstrCnpjEscritorio) = False) Then
                 Throw New Exception("O escritório não possui um perfil no BuddyWeb Portal para ter acesso às notas de seus clientes. Para maiores informações sobre esse novo produto, contactar o suporte técnico do Zentevo Data.")
             End If
 
@@ -271,9 +271,9 @@ Public Class PortalDAL
                 Throw New Exception("A empresa não possui um perfil no BuddyWeb Portal para armazenamento de seus arquivos eletrônicos na nuvem. Para maiores informações sobre esse novo produto, contactar o suporte técnico do Zentevo Data.")
 
             End If
-            Val = True
+            blnRetorno = True
 
-            Return Val
+            Return blnRetorno
 
         Catch ex As Exception
             Throw New Exception(ex.Message)
