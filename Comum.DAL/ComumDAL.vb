@@ -122,7 +122,7 @@ Public Class ComumDAL
         Dim intPosicaoPrimeiroEspaco As Short
         Dim blnTemNumero As Boolean
         Dim blnTipoComplemento As Boolean
-        Dim blnHifen As Boolean
+        Dim blnTemDigito As Boolean
         Dim blnTipoComplemento1 As Boolean
 
         Try
@@ -248,19 +248,19 @@ Public Class ComumDAL
 
                 End If
 
-                ' Despite its name, this flag is True when the street text holds any digit 0-9.
+                ' This flag is True when the street text holds any digit 0-9.
                 ' Without a digit the street is never cut and no number is split.
-                blnHifen = False
+                blnTemDigito = False
                 For intDigito As Integer = 0 To 9
                     If InStr(1, pstrLogradouro, Convert.ToString(intDigito)) > 0 Then
-                        blnHifen = True
+                        blnTemDigito = True
                         Exit For
                     End If
                 Next
 
                 ' The street is shortened only when a marker position was found and a digit
                 ' exists. Setting the flag then lets the number be read below.
-                If intPosicaoPrimeiroEspaco > 0 And blnHifen = True Then
+                If intPosicaoPrimeiroEspaco > 0 And blnTemDigito = True Then
 
                     blnTemNumero = False
                     pstrLogradouro = Microsoft.VisualBasic.Left(pstrLogradouro, intPosicaoPrimeiroEspaco).Trim()
@@ -957,16 +957,16 @@ Public Class ComumDAL
         '**
         '*************************************************************************************
         Try
-            Dim pstrTmp As String = String.Empty
-            Dim pintI As Integer
+            Dim strTmp As String = String.Empty
+            Dim intI As Integer
 
-            For pintI = 1 To pintCount
-                pstrTmp += pstrTexto
+            For intI = 1 To pintCount
+                strTmp += pstrTexto
             Next
 
-            pstrTmp += pstrString
+            strTmp += pstrString
 
-            Return Right(pstrTmp, pintCount)
+            Return Right(strTmp, pintCount)
 
         Catch excecao As Exception
 
@@ -2123,10 +2123,10 @@ Public Class ComumDAL
         If pblnCNPJ Then 'é cnpj
 
             '' Altera Os Valores De Multiplicação 
-            Dim CalcularOMultiplicador = New Integer(11) {5, 4, 3, 2, 9, 8, 7, 6, 5, 4, 3, 2}
+            Dim MultiplicadoresPrimeiroDigito = New Integer(11) {5, 4, 3, 2, 9, 8, 7, 6, 5, 4, 3, 2}
 
             '' Altera Os Valores De Multiplicação 
-            Dim MultiplicadoresSegundoOPasso = New Integer(12) {6, 5, 4, 3, 2, 9, 8, 7, 6, 5, 4, 3, 2}
+            Dim MultiplicadoresSegundoDigito = New Integer(12) {6, 5, 4, 3, 2, 9, 8, 7, 6, 5, 4, 3, 2}
 
             Dim strValor = pstrValor
 
@@ -2149,7 +2149,7 @@ Public Class ComumDAL
 
             ' Cálculo do Primeiro Dígito Verificador
             For i As Integer = 0 To 11
-                soma += Int32.Parse(Numero(i).ToString()) * CalcularOMultiplicador(i)
+                soma += Int32.Parse(Numero(i).ToString()) * MultiplicadoresPrimeiroDigito(i)
             Next
 
             Resto = (soma Mod 11)
@@ -2165,7 +2165,7 @@ Public Class ComumDAL
 
             ' Cálculo do Segundo Dígito Verificador
             For i As Integer = 0 To 12
-                soma += Int32.Parse(Numero(i).ToString()) * MultiplicadoresSegundoOPasso(i)
+                soma += Int32.Parse(Numero(i).ToString()) * MultiplicadoresSegundoDigito(i)
             Next
 
             Resto = (soma Mod 11)
@@ -2182,10 +2182,10 @@ Public Class ComumDAL
         Else 'é cpf
 
             '' Altera Os Valores De Multiplicação 
-            Dim CalcularOMultiplicador = New Integer(8) {10, 9, 8, 7, 6, 5, 4, 3, 2}
+            Dim MultiplicadoresPrimeiroDigito = New Integer(8) {10, 9, 8, 7, 6, 5, 4, 3, 2}
 
             '' Altera Os Valores De Multiplicação 
-            Dim MultiplicadoresSegundoOPasso = New Integer(9) {11, 10, 9, 8, 7, 6, 5, 4, 3, 2}
+            Dim MultiplicadoresSegundoDigito = New Integer(9) {11, 10, 9, 8, 7, 6, 5, 4, 3, 2}
 
             Dim strValor = pstrValor
 
@@ -2208,7 +2208,7 @@ Public Class ComumDAL
 
             ' Cálculo do Primeiro Dígito Verificador
             For i As Integer = 0 To 8
-                soma += Int32.Parse(Numero(i).ToString()) * CalcularOMultiplicador(i)
+                soma += Int32.Parse(Numero(i).ToString()) * MultiplicadoresPrimeiroDigito(i)
             Next
 
             Resto = (soma Mod 11)
@@ -2224,7 +2224,7 @@ Public Class ComumDAL
 
             ' Cálculo do Segundo Dígito Verificador
             For i As Integer = 0 To 9
-                soma += Int32.Parse(Numero(i).ToString()) * MultiplicadoresSegundoOPasso(i)
+                soma += Int32.Parse(Numero(i).ToString()) * MultiplicadoresSegundoDigito(i)
             Next
 
             Resto = (soma Mod 11)

@@ -34,7 +34,7 @@ Public Class CryptografiaDAL
         Dim strTextoCripto As String = ""
         Dim intCaracter As Integer
         For i = 1 To Len(pstrTexto)
-            If IsPair(i) Then
+            If IsEven(i) Then
                 intCaracter = Asc(Mid(pstrTexto, i, 1)) + 50 + CInt(i)
             Else
                 intCaracter = Asc(Mid(pstrTexto, i, 1)) + 50 - CInt(i)
@@ -52,7 +52,7 @@ Public Class CryptografiaDAL
         Dim strTextoCripto As String = ""
         Dim intCaracter As Integer
         For i = 1 To Len(pstrTexto)
-            If IsPair(i) Then
+            If IsEven(i) Then
                 intCaracter = Asc(Mid(pstrTexto, i, 1)) - 50 - CInt(i)
             Else
                 intCaracter = Asc(Mid(pstrTexto, i, 1)) - 50 + CInt(i)
@@ -66,8 +66,8 @@ Public Class CryptografiaDAL
         Next
         DeCrypt = strTextoCripto
     End Function
-    Private Function IsPair(ByVal pobjValor As Object) As Boolean
-        IsPair = ((pobjValor Mod 2) - 1)
+    Private Function IsEven(ByVal pobjValor As Object) As Boolean
+        IsEven = ((pobjValor Mod 2) - 1)
     End Function
 
     Public Function DescriptografaBase64ToString(pstrBase64 As String) As String Implements ICryptografia.DescriptografaBase64ToString
