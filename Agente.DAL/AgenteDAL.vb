@@ -104,7 +104,7 @@ Public Class AgenteDAL
                 For i As Integer = 0 To pLog.Count - 1
 
                     strTexto = "[" & pLog(i).DataHora.ToString & "]" & Space(1) & pLog(i).Mensagem
-                    strTextoRetorno = CStr(strTextoRetorno & strTexto & vbCrLf)
+                    strTextoRetorno = strTextoRetorno & strTexto & vbCrLf
 
                 Next
 
@@ -122,7 +122,7 @@ Public Class AgenteDAL
 
                 Dim objStreamWriter As New StreamWriter(strArquivo, True, Encoding.GetEncoding("latin1"))
 
-                objStreamWriter.Write(CStr(strTextoRetorno & vbCrLf))
+                objStreamWriter.Write(strTextoRetorno & vbCrLf)
 
                 objStreamWriter.Close()
 
@@ -231,16 +231,16 @@ Public Class AgenteDAL
 
             If File.Exists(pstrArquivo) Then
 
-                Dim objSteamReader As New StreamReader(pstrArquivo)
+                Dim objStreamReader As New StreamReader(pstrArquivo)
 
-                strLinha = objSteamReader.ReadLine
+                strLinha = objStreamReader.ReadLine
 
                 While strLinha <> vbNullString
                     strResultado = strResultado & strLinha & Chr(10)
-                    strLinha = objSteamReader.ReadLine
+                    strLinha = objStreamReader.ReadLine
                 End While
 
-                objSteamReader.Close()
+                objStreamReader.Close()
 
             End If
 
@@ -278,9 +278,7 @@ Public Class AgenteDAL
 
         Try
 
-            Dim objConfiguracoes As New ConfiguracoesInfo
-            Dim objAgentes As New AgentesInfo
-            Dim strCnpj As String = String.Empty
+            Dim objAgentes As AgentesInfo
 
             'Busca os dados do agente
             objAgentes = RetornaDadosAgente(SistemaAgenteInfo.CnpjEscritorio)
@@ -301,7 +299,6 @@ Public Class AgenteDAL
     Private Function MontaConfiguracao(ByVal pInfoAgentes As AgentesInfo) As ConfiguracoesInfo
 
         Dim objConfiguracoes As New ConfiguracoesInfo
-        Dim objMascaraDefault As System.Globalization.CultureInfo = New Globalization.CultureInfo("pt-BR")
 
         Try
 
@@ -317,9 +314,6 @@ Public Class AgenteDAL
                 For i As Integer = 0 To pInfoAgentes.tarefas.Count - 1
 
                     For a As Integer = 0 To pInfoAgentes.tarefas.Item(i).conexoes.Count - 1
-
-                        Dim intI As Integer = i
-                        Dim intA As Integer = a
 
                         .ListInfoConexao.Add(New ConfiguracoesConexaoInfo With {.Servidor = pInfoAgentes.tarefas(i).conexoes(a).cnx_servidor, _
                                                                                 .Porta = pInfoAgentes.tarefas(i).conexoes(a).cnx_porta, _
@@ -341,7 +335,7 @@ Public Class AgenteDAL
                                 If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) >= Now.Date.ToString("dd/MM/yyyy") Then
 
                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy"))
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                 End If
 
@@ -352,12 +346,12 @@ Public Class AgenteDAL
                                 If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) <= Now.ToString("dd/MM/yyyy") Then
 
                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Now.ToString("dd/MM/yyyy")
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                 Else
 
                                     .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy"))
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                 End If
 
@@ -367,8 +361,8 @@ Public Class AgenteDAL
                                 'Verifica se já passou da data de início
                                 If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) >= Now.Date.ToString("dd/MM/yyyy") Then
 
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy").ToString)
-                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss").ToString
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy"))
+                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                 End If
 
@@ -377,31 +371,31 @@ Public Class AgenteDAL
 
                                     If pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirdomingo = True And Now.DayOfWeek = DayOfWeek.Sunday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirsegunda = True And Now.DayOfWeek = DayOfWeek.Monday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirterca = True And Now.DayOfWeek = DayOfWeek.Tuesday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirquarta = True And Now.DayOfWeek = DayOfWeek.Wednesday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirquinta = True And Now.DayOfWeek = DayOfWeek.Thursday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirsexta = True And Now.DayOfWeek = DayOfWeek.Friday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     ElseIf pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirsabado = True And Now.DayOfWeek = DayOfWeek.Saturday Then
                                         'Seta a hora do item do agendamento
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss")
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     End If
 
@@ -411,7 +405,7 @@ Public Class AgenteDAL
                                 Else
 
                                     'Pega a menor data a repetir, a partir da data de início
-                                    Dim objDataInicio As Date = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio)
+                                    Dim objDataInicio As Date = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio
                                     Dim intDomingo As Int32 = -1
                                     Dim intSegunda As Int32 = -1
                                     Dim intTerca As Int32 = -1
@@ -455,13 +449,13 @@ Public Class AgenteDAL
                                         If cont = 0 Then
                                             arrInfoHoras(cont) = Convert.ToDateTime(.ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data).Add(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.TimeOfDay)
                                         Else
-                                            arrInfoHoras(cont) = Convert.ToDateTime(Convert.ToDateTime(arrInfoHoras(cont - 1))).AddHours(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora)
+                                            arrInfoHoras(cont) = arrInfoHoras(cont - 1).AddHours(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora)
                                         End If
 
                                         'Se a hora for maior que a hora atual para iniciar e o dia que deverá buscar as informações também deve ser maior ou igual à hora atual, então, seta o horário
-                                        If Convert.ToDateTime(arrInfoHoras(cont)) >= Convert.ToDateTime(Now) Then
+                                        If arrInfoHoras(cont) >= Now Then
 
-                                            .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(arrInfoHoras(cont)).ToString("HH:mm:ss")
+                                            .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = arrInfoHoras(cont).ToString("HH:mm:ss")
 
                                             Exit For
 
@@ -480,12 +474,12 @@ Public Class AgenteDAL
 
                                     If Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy")) >= Now.Date.ToString("dd/MM/yyyy") Then
 
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy").ToString)
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss").ToString
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("dd/MM/yyyy"))
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss")
 
                                     End If
 
-                                    Dim objDataInicial As Date = Convert.ToDateTime(Now.ToString("dd/MM/yyyy").ToString)
+                                    Dim objDataInicial As Date = Convert.ToDateTime(Now.ToString("dd/MM/yyyy"))
                                     Dim intMenorMes As Int16
                                     Dim intMenorDia As Int16
 
@@ -534,7 +528,7 @@ Public Class AgenteDAL
                                         End If
 
                                         'Carrega a hora que deverá o agente ser inicializado
-                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio).ToString("HH:mm:ss", Globalization.CultureInfo.GetCultureInfo("pt-BR"))
+                                        .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.ToString("HH:mm:ss", Globalization.CultureInfo.GetCultureInfo("pt-BR"))
 
                                         'Carrega o total de dias do mês
                                         Dim intDiasMes As Integer = 0
@@ -617,7 +611,7 @@ Public Class AgenteDAL
 
                                         Else
 
-                                            objDataInicial = Convert.ToDateTime("01" & "/" & Convert.ToString("00" & Convert.ToString(objDataInicial.Month)).Substring(Convert.ToString("00" & Convert.ToString(objDataInicial.Month)).Length - 2, 2) & "/" & objDataInicial.Year.ToString).AddMonths(1)
+                                            objDataInicial = Convert.ToDateTime("01" & "/" & ("00" & Convert.ToString(objDataInicial.Month)).Substring(("00" & Convert.ToString(objDataInicial.Month)).Length - 2, 2) & "/" & objDataInicial.Year.ToString).AddMonths(1)
 
                                         End If
 
@@ -626,8 +620,8 @@ Public Class AgenteDAL
                                     'Se o dia menor foi carregado então completa para a razão principal do sistema
                                     If intMenorDia > 0 Then
 
-                                        Dim strDiaCompletado As String = Convert.ToString("00" & Convert.ToString(intMenorDia)).Substring(Convert.ToString("00" & Convert.ToString(intMenorDia)).Length - 2, 2)
-                                        Dim strMesCompletado As String = Convert.ToString("00" & Convert.ToString(intMenorMes)).Substring(Convert.ToString("00" & Convert.ToString(intMenorMes)).Length - 2, 2)
+                                        Dim strDiaCompletado As String = ("00" & Convert.ToString(intMenorDia)).Substring(("00" & Convert.ToString(intMenorDia)).Length - 2, 2)
+                                        Dim strMesCompletado As String = ("00" & Convert.ToString(intMenorMes)).Substring(("00" & Convert.ToString(intMenorMes)).Length - 2, 2)
 
                                         'Seta a data maior
                                         .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Data = strDiaCompletado & "/" & strMesCompletado & "/" & objDataInicial.Year.ToString
@@ -644,15 +638,15 @@ Public Class AgenteDAL
                                                 ReDim Preserve arrInfoHoras(cont)
 
                                                 If cont = 0 Then
-                                                    arrInfoHoras(cont) = Convert.ToDateTime(objDataInicial).Add(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.TimeOfDay)
+                                                    arrInfoHoras(cont) = objDataInicial.Add(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_datainicio.TimeOfDay)
                                                 Else
-                                                    arrInfoHoras(cont) = Convert.ToDateTime(Convert.ToDateTime(arrInfoHoras(cont - 1))).AddHours(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora)
+                                                    arrInfoHoras(cont) = arrInfoHoras(cont - 1).AddHours(pInfoAgentes.tarefas.Item(i).conexoes.Item(a).atualizacao(b).trf_repetirhora)
                                                 End If
 
                                                 'Se a hora for maior que a hora atual para iniciar e o dia que deverá buscar as informações também deve ser maior ou igual à hora atual, então, seta o horário
-                                                If Convert.ToDateTime(arrInfoHoras(cont)) >= Convert.ToDateTime(Now) Then
+                                                If arrInfoHoras(cont) >= Now Then
 
-                                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = Convert.ToDateTime(arrInfoHoras(cont), objMascaraDefault).ToString("HH:mm:ss")
+                                                    .ListInfoConexao.Item(.ListInfoConexao.Count - 1).InfoAtualizacao.Hora = arrInfoHoras(cont).ToString("HH:mm:ss")
 
                                                     Exit For
 
@@ -709,16 +703,16 @@ Public Class AgenteDAL
 
             If File.Exists(pstrArquivo) Then
 
-                Dim objSteamReader As New StreamReader(pstrArquivo)
+                Dim objStreamReader As New StreamReader(pstrArquivo)
 
-                strLinha = objSteamReader.ReadLine
+                strLinha = objStreamReader.ReadLine
 
                 While strLinha <> vbNullString
                     strResultado = strResultado & strLinha & Chr(10)
-                    strLinha = objSteamReader.ReadLine
+                    strLinha = objStreamReader.ReadLine
                 End While
 
-                objSteamReader.Close()
+                objStreamReader.Close()
 
             End If
 
@@ -763,14 +757,14 @@ Public Class AgenteDAL
             Dim detalhes As New DataTable("Detalhes") : detalhes.Columns.Add("cnpj", GetType(String)) : detalhes.Columns.Add("servidor", GetType(String)) : detalhes.Columns.Add("base", GetType(String)) : detalhes.Columns.Add("id_tarefa", GetType(String)) : detalhes.Columns.Add("acao", GetType(String)) : detalhes.Columns.Add("usuario", GetType(String)) : detalhes.Columns.Add("detalhe", GetType(String)) : objDataSet.Tables.Add(detalhes)
 
             'AGENTE
-            Dim nweAgente As DataRow = objDataSet.Tables("Agente").NewRow
+            Dim newAgente As DataRow = objDataSet.Tables("Agente").NewRow
 
-            nweAgente(0) = pAgente.ID
-            nweAgente(1) = pAgente.Cnpj
-            nweAgente(2) = pAgente.RazaoSocial
-            nweAgente(3) = pAgente.TempoDeBusca
+            newAgente(0) = pAgente.ID
+            newAgente(1) = pAgente.Cnpj
+            newAgente(2) = pAgente.RazaoSocial
+            newAgente(3) = pAgente.TempoDeBusca
 
-            objDataSet.Tables("Agente").Rows.Add(nweAgente)
+            objDataSet.Tables("Agente").Rows.Add(newAgente)
 
             If Not (pAgente.ListInfoConexao Is Nothing) Then
 
@@ -1261,17 +1255,17 @@ Public Class AgenteDAL
                             For a As Integer = 0 To lstInfo.Count - 1
 
                                 'A INFORMAÇÃO ESTÁ VINDO ROPRIA DA TRANSFERÊNCIA
-                                Dim strArquivo As String = RetornaSistema(Convert.ToString(lstInfo(a)))
+                                Dim strArquivo As String = RetornaSistema(lstInfo(a))
 
                                 If Not String.IsNullOrEmpty(strArquivo) Then
 
                                     If strArquivo = pConexao.InfoAtualizacao.ListInfoSistema(intSistemas).Sistema Then
 
-                                        Dim dteDataHora As DateTime = RetornaDataHora(Convert.ToString(lstInfo(a)))
+                                        Dim dteDataHora As DateTime = RetornaDataHora(lstInfo(a))
 
                                         If dteDataUltima <= dteDataHora And dteDataHora < DateTime.Now Then
                                             dteDataUltima = dteDataHora
-                                            strNomeArquivo = RetornaNomeArquivo(Convert.ToString(lstInfo(a)))
+                                            strNomeArquivo = RetornaNomeArquivo(lstInfo(a))
                                             strUrlDownload = ConfigurationManager.AppSettings("UrlDownloads")
                                         End If
 
@@ -1290,19 +1284,19 @@ Public Class AgenteDAL
                             For a As Integer = 0 To lstInfoWeb.Count - 1
 
                                 'A INFORMAÇÃO ESTÁ VINDO ROPRIA DA TRANSFERÊNCIA
-                                Dim strArquivo As String = RetornaSistema(Convert.ToString(lstInfoWeb(a)))
+                                Dim strArquivo As String = RetornaSistema(lstInfoWeb(a))
 
                                 If Not String.IsNullOrEmpty(strArquivo) Then
 
                                     If strArquivo = pConexao.InfoAtualizacao.ListInfoSistema(intSistemas).Sistema Then
 
-                                        Dim dteDataHora As DateTime = RetornaDataHora(Convert.ToString(lstInfoWeb(a)))
+                                        Dim dteDataHora As DateTime = RetornaDataHora(lstInfoWeb(a))
 
                                         If dteDataUltima < dteDataHora Then
 
                                             dteDataUltima = dteDataHora
 
-                                            strNomeArquivo = RetornaNomeArquivo(Convert.ToString(lstInfoWeb(a)))
+                                            strNomeArquivo = RetornaNomeArquivo(lstInfoWeb(a))
 
                                             strUrlDownload = ConfigurationManager.AppSettings("UrlDownloadsBuddyWeb")
 
@@ -1412,7 +1406,7 @@ Public Class AgenteDAL
             strExecutavel = strExecutavel.Substring(1, strExecutavel.Length - 7)
             objChaveRegistro.Close()
 
-            If Right(strDiretorioExtracao, 1) <> "\" Then strDiretorioExtracao = CStr(strDiretorioExtracao + "\")
+            If Right(strDiretorioExtracao, 1) <> "\" Then strDiretorioExtracao = strDiretorioExtracao + "\"
 
             'Os caminhos vão entre aspas, pois podem ter espaços; a barra final da pasta é dobrada para não escapar a aspa
             Dim strParametros As String = " X" & Space(2) & """" & strArquivo & """" & Space(2) & """" & strDiretorioExtracao & "\"" -o+ -inul "
@@ -1588,25 +1582,25 @@ Public Class AgenteDAL
 
                     'Verifica se o aplicativo é o que importa
                     If Not String.IsNullOrEmpty(arrArquivo(0)) Then
-                        If Convert.ToString(itprocess.ProcessName).ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(0)) >= 0 Then
+                        If itprocess.ProcessName.ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(0)) >= 0 Then
                             itprocess.Kill()
                         End If
                     End If
 
                     If Not String.IsNullOrEmpty(arrArquivo(1)) Then
-                        If Convert.ToString(itprocess.ProcessName).ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(1)) >= 0 Then
+                        If itprocess.ProcessName.ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(1)) >= 0 Then
                             itprocess.Kill()
                         End If
                     End If
 
                     If Not String.IsNullOrEmpty(arrArquivo(2)) Then
-                        If Convert.ToString(itprocess.ProcessName).ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(2)) >= 0 Then
+                        If itprocess.ProcessName.ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(2)) >= 0 Then
                             itprocess.Kill()
                         End If
                     End If
 
                     If Not String.IsNullOrEmpty(arrArquivo(3)) Then
-                        If Convert.ToString(itprocess.ProcessName).ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(3)) >= 0 Then
+                        If itprocess.ProcessName.ToLower.Replace(" ", String.Empty).IndexOf(arrArquivo(3)) >= 0 Then
                             itprocess.Kill()
                         End If
                     End If
@@ -1633,27 +1627,27 @@ Public Class AgenteDAL
             Dim strExecutavel As String = String.Empty
 
             If pstrSistema.ToLower = "Arquivo".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\arquivo.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\arquivo.exe "
             ElseIf pstrSistema.ToLower = "CadastroGeral".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\cadastrogeral.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\cadastrogeral.exe "
             ElseIf pstrSistema.ToLower = "ClubeHipico".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\clubehipico.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\clubehipico.exe "
             ElseIf pstrSistema.ToLower = "Contábil".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema.Replace("á", "a") & "\contabil.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema.Replace("á", "a") & "\contabil.exe "
             ElseIf pstrSistema.ToLower = "Controller".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\controller.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\controller.exe "
             ElseIf pstrSistema.ToLower = "Custos".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\custos.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\custos.exe "
             ElseIf pstrSistema.ToLower = "Declarar".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\declarar.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\declarar.exe "
             ElseIf pstrSistema.ToLower = "Escrita".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\EscritaFiscal\escritafiscal.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\EscritaFiscal\escritafiscal.exe "
             ElseIf pstrSistema.ToLower = "Fluxo".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\fluxo.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\fluxo.exe "
             ElseIf pstrSistema.ToLower = "Folha".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\FolhaPagamento\folhapagamento.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\FolhaPagamento\folhapagamento.exe "
             ElseIf pstrSistema.ToLower = "Lalur".ToLower Then
-                strExecutavel = CStr(pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\lalur.exe ")
+                strExecutavel = pConexao.InfoAtualizacao.PastaInstalacao & "\" & pstrSistema & "\lalur.exe "
             End If
 
             'Executa o ixsatro-update
@@ -1690,7 +1684,7 @@ Public Class AgenteDAL
                 End If
 
                 'chama o executável ixsatro com os parâmetros
-                Shell(CStr(strExecutavel & strParametros), AppWinStyle.NormalFocus, True)
+                Shell(strExecutavel & strParametros, AppWinStyle.NormalFocus, True)
 
                 If File.Exists(pConexao.InfoAtualizacao.PastaInstalacao & "\config_agente.txt") Then File.Delete(pConexao.InfoAtualizacao.PastaInstalacao & "\config_agente.txt")
 
@@ -1712,24 +1706,24 @@ Public Class AgenteDAL
             Dim strParametros As String = String.Empty
 
             If pImportacao = EnuImportacao.NFeNFCe Then
-                strParametros = CStr(strParametros & "|tipoimportacao=1 ")
+                strParametros = strParametros & "|tipoimportacao=1 "
             ElseIf pImportacao = EnuImportacao.SPED Then
-                strParametros = CStr(strParametros & "|tipoimportacao=2 ")
+                strParametros = strParametros & "|tipoimportacao=2 "
             ElseIf pImportacao = EnuImportacao.SATCFe Then
-                strParametros = CStr(strParametros & "|tipoimportacao=3 ")
+                strParametros = strParametros & "|tipoimportacao=3 "
             ElseIf pImportacao = EnuImportacao.NFSe Then
-                strParametros = CStr(strParametros & "|tipoimportacao=5 ")
+                strParametros = strParametros & "|tipoimportacao=5 "
             End If
 
-            strParametros = CStr(strParametros & "|server=" & pConexao.Servidor & "|porta=" & pConexao.Porta & "|usuario=" & pConexao.Usuario & "|senha=" & pConexao.Senha & "|bancodados=" & pConexao.BancoDeDados & " ")
-            strParametros = CStr(strParametros & "|automatica=true|arquivo=" & pstrPasta)
+            strParametros = strParametros & "|server=" & pConexao.Servidor & "|porta=" & pConexao.Porta & "|usuario=" & pConexao.Usuario & "|senha=" & pConexao.Senha & "|bancodados=" & pConexao.BancoDeDados & " "
+            strParametros = strParametros & "|automatica=true|arquivo=" & pstrPasta
 
             If SistemaAgenteInfo.GeraLog Then
-                strParametros = CStr(strParametros & "|geralog=true|agentelog=true")
+                strParametros = strParametros & "|geralog=true|agentelog=true"
             End If
 
             If File.Exists(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe") Then
-                Shell(CStr(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe " & strParametros), AppWinStyle.MinimizedFocus, False)
+                Shell(Application.StartupPath & "\Aplicativos\Importacao.UI.Windows.exe " & strParametros, AppWinStyle.MinimizedFocus, False)
             End If
 
         Catch ex As Exception
@@ -1799,25 +1793,25 @@ Public Class AgenteDAL
             Dim strParametros As String = String.Empty
 
             If pImportacao = EnuDeclaracao.EFDReinf Then
-                strParametros = CStr(strParametros & "|tipoimportacao=1 ")
+                strParametros = strParametros & "|tipoimportacao=1 "
             End If
 
-            strParametros = CStr(strParametros & "|server=" & pConexao.Servidor & "|porta=" & pConexao.Porta & "|usuario=" & pConexao.Usuario & "|senha=" & pConexao.Senha & "|bancodados=" & pConexao.BancoDeDados & " ")
-            strParametros = CStr(strParametros & "|usuariosistema=" & pstrUsuario & "|competencia=" & pstrCompetencia)
-            strParametros = CStr(strParametros & "|automatica=true|inscricao=" & pstrInscricaoEmpresa)
+            strParametros = strParametros & "|server=" & pConexao.Servidor & "|porta=" & pConexao.Porta & "|usuario=" & pConexao.Usuario & "|senha=" & pConexao.Senha & "|bancodados=" & pConexao.BancoDeDados & " "
+            strParametros = strParametros & "|usuariosistema=" & pstrUsuario & "|competencia=" & pstrCompetencia
+            strParametros = strParametros & "|automatica=true|inscricao=" & pstrInscricaoEmpresa
 
             If SistemaAgenteInfo.UsuarioBririLix Then
-                strParametros = CStr(strParametros & "|usuariobririlix=true")
+                strParametros = strParametros & "|usuariobririlix=true"
             Else
-                strParametros = CStr(strParametros & "|usuariobririlix=false")
+                strParametros = strParametros & "|usuariobririlix=false"
             End If
 
             If SistemaAgenteInfo.GeraLog Then
-                strParametros = CStr(strParametros & "|geralog=true|agentelog=true")
+                strParametros = strParametros & "|geralog=true|agentelog=true"
             End If
 
             If File.Exists(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe") Then
-                Shell(CStr(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe " & strParametros), AppWinStyle.MinimizedFocus, False)
+                Shell(Application.StartupPath & "\Aplicativos\Declaracao.UI.Windows.exe " & strParametros, AppWinStyle.MinimizedFocus, False)
             End If
 
         Catch ex As Exception
@@ -1876,8 +1870,8 @@ Public Class AgenteDAL
             For Each strArquivo As String In colFiles
 
                 'Apaga qualquer outro executável deferente do Agente em Background
-                If My.Computer.FileSystem.GetName(Convert.ToString(strArquivo)) <> "Agente.UI.Windows.exe" Then
-                    File.Delete(Convert.ToString(strArquivo))
+                If My.Computer.FileSystem.GetName(strArquivo) <> "Agente.UI.Windows.exe" Then
+                    File.Delete(strArquivo)
                 End If
 
             Next
@@ -1901,8 +1895,8 @@ Public Class AgenteDAL
 
                     Dim strHoraAtual As String = Convert.ToString(DateTime.Now.Hour) & ":" & Convert.ToString(DateTime.Now.Minute)
                     Dim strHoraCadastrada As String = pstrHora
-                    Dim strHoraAtualCadastro As String = Convert.ToDateTime(DateTime.Now.ToString).ToString("HH:mm:ss")
-                    Dim strHoraAtualMenosUmMinuto As String = Convert.ToDateTime(DateTime.Now.AddMinutes(-1).ToString).ToString("HH:mm:ss")
+                    Dim strHoraAtualCadastro As String = DateTime.Now.ToString("HH:mm:ss")
+                    Dim strHoraAtualMenosUmMinuto As String = DateTime.Now.AddMinutes(-1).ToString("HH:mm:ss")
 
                     If strHoraCadastrada.Length = 8 Then
                         strHoraCadastrada = strHoraCadastrada.Substring(0, 5)
@@ -1946,11 +1940,11 @@ Public Class AgenteDAL
 
             If pintQuantidade > 0 Then
                 For i As Integer = 0 To pintQuantidade - 1
-                    strRetorno = CStr(strRetorno & pstrTextoCompletar)
+                    strRetorno = strRetorno & pstrTextoCompletar
                 Next
             End If
 
-            strRetorno = CStr(strRetorno & pstrString)
+            strRetorno = strRetorno & pstrString
             strRetorno = Right(strRetorno, pintQuantidade)
 
         Catch ex As Exception
