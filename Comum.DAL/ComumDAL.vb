@@ -335,14 +335,14 @@ Public Class ComumDAL
                 End If
 
                 '' Se Existe Ja Preenche O Complemento
-                If intEspacoComplemento1 > 0 And String.IsNullOrEmpty(Convert.ToString(pstrComplemento)) Then
+                If intEspacoComplemento1 > 0 And String.IsNullOrEmpty(pstrComplemento) Then
 
                     If Not String.IsNullOrEmpty(pstrNumero) Then
 
                         ' IndexOf is 0-based and starts after the first split point, so this finds
                         ' a second space. That space is the split used when a marker word precedes
                         ' the digits.
-                        intTipoComplemento = Convert.ToString(pstrNumero).IndexOf(" ", intEspacoComplemento1 + 1)
+                        intTipoComplemento = pstrNumero.IndexOf(" ", intEspacoComplemento1 + 1)
 
                         If intTipoComplemento > 0 Then
 
@@ -377,7 +377,7 @@ Public Class ComumDAL
 
                             End If
 
-                            If Not String.IsNullOrEmpty(Convert.ToString(pstrNumero)) Then
+                            If Not String.IsNullOrEmpty(pstrNumero) Then
 
                                 ' Marker words are removed after the split, so only the value
                                 ' remains. The number is left upper-cased.
@@ -1062,7 +1062,7 @@ Public Class ComumDAL
         '*************************************************************************************
         Try
 
-            Dim strCampo As String = Convert.ToString(pstrTexto)
+            Dim strCampo As String = pstrTexto
 
             strCampo = strCampo.Replace("á", "a")
             strCampo = strCampo.Replace("Á", "A")
@@ -1231,7 +1231,7 @@ Public Class ComumDAL
 
             Dim blnRetorno As Boolean = False
 
-            If Left(Convert.ToString(File.ReadAllText(pstrCaminho)).Replace(vbLf, String.Empty), 1) = "<" Then
+            If Left(File.ReadAllText(pstrCaminho).Replace(vbLf, String.Empty), 1) = "<" Then
                 blnRetorno = True
             End If
 
@@ -1270,7 +1270,7 @@ Public Class ComumDAL
 
             Dim strTipo As String = String.Empty
 
-            If Not String.IsNullOrEmpty(Convert.ToString(pstrEndereco)) Then
+            If Not String.IsNullOrEmpty(pstrEndereco) Then
                 strTipo = pstrEndereco.ToUpper()
             End If
 
@@ -1822,7 +1822,7 @@ Public Class ComumDAL
                         ' both give "05/2010", because 0520 is below 1900.
                         If strConteudoFormatado.Length = 6 Then
                             If Convert.ToInt16(Microsoft.VisualBasic.Left(strConteudoFormatado, 4)) > 1900 Then
-                                strConteudoFormatado = Convert.ToString(Me.DesinverteCompetencia(strConteudoFormatado)).Insert(2, "/")
+                                strConteudoFormatado = Me.DesinverteCompetencia(strConteudoFormatado).Insert(2, "/")
                             Else
                                 strConteudoFormatado = strConteudoFormatado.Insert(2, "/")
                             End If
