@@ -1786,13 +1786,13 @@ Public Class AgenteDAL
 
     End Sub
 
-    Private Sub ChamaBuddyWebDeclaracaoAutomatica(ByVal pImportacao As EnuDeclaracao, ByVal pstrUsuario As String, ByVal pstrInscricaoEmpresa As String, ByVal pstrCompetencia As String, ByVal pConexao As ConfiguracoesConexaoInfo)
+    Private Sub ChamaBuddyWebDeclaracaoAutomatica(ByVal pDeclaracao As EnuDeclaracao, ByVal pstrUsuario As String, ByVal pstrInscricaoEmpresa As String, ByVal pstrCompetencia As String, ByVal pConexao As ConfiguracoesConexaoInfo)
 
         Try
 
             Dim strParametros As String = String.Empty
 
-            If pImportacao = EnuDeclaracao.EFDReinf Then
+            If pDeclaracao = EnuDeclaracao.EFDReinf Then
                 strParametros = strParametros & "|tipoimportacao=1 "
             End If
 
