@@ -9,7 +9,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>
-''' The agent's jobs, against the stand-ins (nginx started by stubs/web/inicia.sh, the host programs
+''' The agent's work, against the stand-ins (nginx started by stubs/web/inicia.sh, the host programs
 ''' of stubs/programas), and the rules of its schedule. Each test has its own install folder,
 ''' &lt;temp&gt;/IxsaTro, with the agent's folder Agente inside it.
 ''' </summary>

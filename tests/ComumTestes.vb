@@ -7,7 +7,7 @@ Imports Comum.Modelo
 Imports DataBase.Modelo
 
 ''' <summary>
-''' Jobs of the common library that need no database, called through Comum.BLL.
+''' What the common library does without a database, called through Comum.BLL.
 ''' </summary>
 Public Class ComumTestes
     Implements IDisposable
@@ -377,7 +377,7 @@ Public Class ComumTestes
 End Class
 
 ''' <summary>
-''' Jobs that read or change shared state: the working directory, the settings store, the filter,
+''' Methods that read or change shared state: the working directory, the settings store, the filter,
 ''' the XPO data layer and the wait form. Each test restores what it changes.
 ''' </summary>
 <Collection("Estado")>
@@ -476,7 +476,7 @@ Public Class ComumEstadoTestes
                 Assert.Equal(strErro, objComum.FormataErro(EnuTipoErro.Sub, Err, New Exception(strErro)))
             End Try
 
-            ' A job's failure reaches the caller already formatted.
+            ' A method's failure reaches the caller already formatted.
             Dim strFalha As String = Assert.Throws(Of Exception)(Function() objComum.VerificaSeXmlValido(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")))).Message
             Assert.StartsWith("Informações do Erro:", strFalha)
             Assert.Contains("- Método: Function VerificaSeXmlValido()", strFalha)
